@@ -38,8 +38,8 @@ namespace Proxy_Checker
         }
         static void ReadJson()
         {
-            // The file is kept as raw text. It is not parsed as JSON; ScrapeUrl and CheckUrl pull
-            // values out of it with regular expressions.
+            // The file is kept as raw text. It is not parsed as JSON; ScrapeUrl, CheckUrl and
+            // JudgeUrl pull values out of it with regular expressions.
             data = File.ReadAllText("Config.json").ToString();
         }
 
@@ -83,7 +83,7 @@ namespace Proxy_Checker
                     request.ConnectTimeout = timeout * 1000;
                     // Any exception before this point or from the request counts the proxy as
                     // dead. That includes a proxy line that fails to parse.
-                    request.Get("http://203.0.113.10/judge/");
+                    request.Get(JudgeUrl(data));
                     Console.ForegroundColor = ConsoleColor.Green;
                     Console.WriteLine("Good - " + proxy + " - HTTP");
                     // All checks share one static writer, so the path is set to the same value
@@ -110,7 +110,7 @@ namespace Proxy_Checker
                     request.UserAgent = "Mozilla/5.0 (Windows NT 10.0; WOW64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/65.0.3325.183 Safari/537.36 Viv/1.96.1147.52";
                     request.Proxy = Socks4ProxyClient.Parse(proxy);
                     request.ConnectTimeout = timeout * 1000;
-                    request.Get("http://203.0.113.10/judge/");
+                    request.Get(JudgeUrl(data));
                     Console.ForegroundColor = ConsoleColor.Green;
                     Console.WriteLine("Good - " + proxy + " - Socks4");
                     writer.FilePath = WorkingPath;
@@ -134,7 +134,7 @@ namespace Proxy_Checker
                     request.UserAgent = "Mozilla/5.0 (Windows NT 10.0; WOW64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/65.0.3325.183 Safari/537.36 Viv/1.96.1147.52";
                     request.Proxy = Socks5ProxyClient.Parse(proxy);
                     request.ConnectTimeout = timeout * 1000;
-                    request.Get("http://203.0.113.10/judge/");
+                    request.Get(JudgeUrl(data));
 
                     Console.ForegroundColor = ConsoleColor.Green;
                     Console.WriteLine("Good - " + proxy + " - Socks5");
@@ -164,7 +164,7 @@ namespace Proxy_Checker
                     request.UserAgent = "Mozilla/5.0 (Windows NT 10.0; WOW64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/65.0.3325.183 Safari/537.36 Viv/1.96.1147.52";
                     request.Proxy = HttpProxyClient.Parse(proxy);
                     request.ConnectTimeout = timeout * 1000; //( SENCE I USE ms AS UNIT INSTEAD OF seconds, add 1000)
-                    request.Get("http://203.0.113.10/judge/");
+                    request.Get(JudgeUrl(data));
                     Console.ForegroundColor = ConsoleColor.Green;
                     Console.WriteLine("Good - " + proxy + " - HTTP");
                     writer.FilePath = WorkingPath;
@@ -317,6 +317,12 @@ namespace Proxy_Checker
                 Environment.Exit(0);
             }
             return "None";
+        }
+
+        static string JudgeUrl(string data)
+        {
+            // Read like CheckUrl. A missing entry leaves the address empty, so every check fails.
+            return Regex.Match(data, "JudgeUrl\": \"(.*?)\"").Groups[1].Value;
         }
     }
 }

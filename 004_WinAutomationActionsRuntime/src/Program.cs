@@ -27,7 +27,15 @@ namespace WinAutomation.Actions.Runtime
             
             Application.EnableVisualStyles();
             Application.SetCompatibleTextRenderingDefault(false);
-            Application.Run(new Form1(args));
+            Application.Run(NewForm1(args));
+        }
+
+        // Mono loads Form1's field types (from the embedded assemblies) when it compiles a method that
+        // creates Form1, so that is kept out of Main, which is compiled before the preload and resolver.
+        [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
+        static Form NewForm1(string[] args)
+        {
+            return new Form1(args);
         }
 
         static Assembly CurrentDomain_AssemblyResolve(object sender, ResolveEventArgs args)

@@ -21,4 +21,23 @@ namespace Proxy_Multiply
                 return default(OutType);
         }
     }
+
+    public class ModuleCommand<InType, OutType> : ModularWinApp.Core.Interfaces.ICommand
+    {
+        private Func<InType, OutType> _action;
+        public ModuleCommand(Func<InType, OutType> action_)
+        {
+            this._action = action_;
+        }
+        /// <summary>
+        /// A command built with a null action still runs and returns default(OutType).
+        /// </summary>
+        public OutType Execute(InType params_)
+        {
+            if (_action != null)
+                return this._action(params_);
+            else
+                return default(OutType);
+        }
+    }
 }

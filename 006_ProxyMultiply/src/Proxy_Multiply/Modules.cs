@@ -4,6 +4,7 @@ using System.ComponentModel.Composition;
 using System.ComponentModel.Composition.Hosting;
 using System.IO;
 using ModularWinApp.Core.Interfaces;
+using Functions;
 using System.Reflection;
 
 namespace Proxy_Multiply
@@ -59,6 +60,13 @@ namespace Proxy_Multiply
             }
             catch (CompositionException)
             {
+            }
+
+            //List every module found for the Add-Ons window
+            Addons.List.Clear();
+            foreach (var module in ModuleList)
+            {
+                Addons.List.Add(new AddonInfo { title = module.Metadata.ModuleName, version = module.Value.GetType().Assembly.GetName().Version.ToString(), status = "Loaded" });
             }
 
             //Assign specific modules to single instances--

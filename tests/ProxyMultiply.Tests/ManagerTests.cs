@@ -1,0 +1,273 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using Proxy_Multiply;
+using Proxy_Multiply.Properties;
+using Xunit;
+
+namespace ProxyMultiply.Tests
+{
+    /// <summary>
+    /// Issue 7: the main window starts and manages its list.
+    /// </summary>
+    public class ManagerTests : IDisposable
+    {
+        private readonly string _dir = Path.Combine(Path.GetTempPath(), "pm-manager-" + Guid.NewGuid().ToString("N"));
+
+        public ManagerTests()
+        {
+            Directory.CreateDirectory(_dir);
+            ListProxies.ClearProxyList();
+            Settings.Default.ProxyList.Clear();
+        }
+
+        public void Dispose()
+        {
+            ListProxies.ClearProxyList();
+            Settings.Default.Reload();
+            Directory.Delete(_dir, true);
+        }
+
+        private static frmMain Open(params string[] args)
+        {
+            return new frmMain(new Form(), args);
+        }
+
+        private static object Call(object target, string name, params object[] args)
+        {
+            return typeof(frmMain).GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(target, args);
+        }
+
+        private static T Get<T>(object target, string name)
+        {
+            return (T)typeof(frmMain).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(target);
+        }
+
+        private static string[] Addresses()
+        {
+            return ListProxies.Proxies.Select(p => p.Address).ToArray();
+        }
+
+        private static void Add(string address, string type = "", string status = "", int speed = 0)
+        {
+            ListProxies.TryAddProxy(new Proxy(address) { Type = type, Status = status, Speed = speed, LastChecked = type == "" ? DateTime.MinValue : DateTime.Now });
+        }
+
+        private string WriteFile(string name, params string[] lines)
+        {
+            string file = Path.Combine(_dir, name);
+            File.WriteAllLines(file, lines);
+            return file;
+        }
+
+        [Fact]
+        public void StartupOpensTheWindowWithLastSessionsProxies()
+        {
+            Settings.Default.ProxyList.AddRange(new[] { "10.0.0.1:80", "10.0.0.2:8080" });
+            using (frmStartup startup = new frmStartup(new string[0]))
+            using (frmMain main = Application.OpenForms.OfType<frmMain>().Single(f => Get<Form>(f, "CallingForm") == startup))
+            {
+                Assert.False(startup.Visible);
+                Assert.True(main.Visible);
+                Assert.Equal(new[] { "10.0.0.1:80", "10.0.0.2:8080" }, Addresses());
+                Assert.Contains("Loaded 2 proxies from your last session.", Get<TextBox>(main, "txtStatusLog").Text);
+            }
+        }
+
+        [Fact]
+        public void InputSwitchLoadsItsFileAndClearSkipsTheLastSession()
+        {
+            Settings.Default.ProxyList.Add("10.0.0.9:80");
+            string input = WriteFile("in.txt", "1.2.3.4:80", "not a proxy", "5.6.7.8:3128");
+            using (Open("/input=" + input))
+                Assert.Equal(new[] { "1.2.3.4:80", "5.6.7.8:3128", "10.0.0.9:80" }, Addresses());
+            ListProxies.ClearProxyList();
+            using (Open("/clear", "/input=" + input))
+                Assert.Equal(new[] { "1.2.3.4:80", "5.6.7.8:3128" }, Addresses());
+        }
+
+        [Fact]
+        public void ImportAddsEachValidNewProxyOfTextAndCsvFiles()
+        {
+            using (frmMain main = Open())
+            {
+                Assert.Equal(2, Call(main, "ImportProxies", WriteFile("a.txt", "1.2.3.4:80", "junk", "1.2.3.4:80", "5.6.7.8:3128")));
+                Assert.Equal(1, Call(main, "ImportProxies", WriteFile("b.csv", "\"Proxy\",\"Speed (milliseconds)\"", "\"9.9.9.9:8080\",\"120\",\"HTTP\"")));
+                Assert.Equal(new[] { "1.2.3.4:80", "5.6.7.8:3128", "9.9.9.9:8080" }, Addresses());
+                Assert.Contains("Imported 1 proxies from b.csv.", Get<TextBox>(main, "txtStatusLog").Text);
+                Assert.Equal("3", Get<Label>(main, "lblTotal").Text);
+            }
+        }
+
+        private static void AddKinds()
+        {
+            Add("1.1.1.1:80", "HTTP", "HTTP: anonymous proxy ");
+            Add("2.2.2.2:80", "HTTP", "HTTP: high anonymous elite proxy , Google enabled ");
+            Add("3.3.3.3:1080", "SOCKS5", "SOCKS5: OK ");
+            Add("4.4.4.4:80", "HTTP", "HTTP: transparent proxy ");
+        }
+
+        [Theory]
+        [InlineData("All proxies", "1.1.1.1:80 2.2.2.2:80 3.3.3.3:1080 4.4.4.4:80")]
+        [InlineData("Anonymous", "1.1.1.1:80")]
+        [InlineData("Elite", "2.2.2.2:80")]
+        [InlineData("Google", "2.2.2.2:80")]
+        [InlineData("SOCKS", "3.3.3.3:1080")]
+        [InlineData("Transparent", "4.4.4.4:80")]
+        public void ExportWritesTheChosenKindAsText(string kind, string expected)
+        {
+            AddKinds();
+            string file = Path.Combine(_dir, "out.txt");
+            using (frmMain main = Open())
+                Call(main, "ExportProxies", kind, file);
+            Assert.Equal(expected.Split(' '), File.ReadAllLines(file));
+        }
+
+        [Fact]
+        public void ExportWritesCsvByExtensionAndEveryKindSeparately()
+        {
+            AddKinds();
+            using (frmMain main = Open())
+            {
+                Call(main, "ExportProxies", "Elite", Path.Combine(_dir, "out.csv"));
+                Call(main, "ExportProxies", "All kinds separately", Path.Combine(_dir, "all.txt"));
+            }
+            string[] csv = File.ReadAllLines(Path.Combine(_dir, "out.csv"));
+            Assert.Equal("\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Region\",\"City\",\"Status\",\"Last Checked\"", csv[0]);
+            Assert.StartsWith("\"2.2.2.2:80\",\"0\",\"HTTP\",", csv[1]);
+            Assert.Equal(2, csv.Length);
+            foreach (string kind in new[] { "Anonymous", "Elite", "Google", "SOCKS", "Transparent" })
+                Assert.Single(File.ReadAllLines(Path.Combine(_dir, "all " + kind + ".txt")));
+        }
+
+        [Fact]
+        public void CopyAndEachDeleteActOnTheirProxies()
+        {
+            Add("1.1.1.1:80", "HTTP", "HTTP: anonymous proxy , Google enabled ");
+            Add("2.2.2.2:80", "HTTP", "HTTP: high anonymous elite proxy ");
+            Add("3.3.3.3:80");
+            Add("4.4.4.4:80", "N/A", "HTTP: unknown anonymity ");
+            Add("5.5.5.5:1080", "SOCKS5", "SOCKS5: OK ");
+            using (frmMain main = Open())
+            {
+                ListViewFlickerFree list = Get<ListViewFlickerFree>(main, "lvProxies");
+                main.Show();
+                Call(main, "UpdateTotalProxyCount");
+                list.SelectedIndices.Add(1);
+                Call(main, "CopySelectedProxies");
+                Assert.Equal("2.2.2.2:80", Clipboard.GetText().Trim());
+                Call(main, "selectedProxiesOnlyToolStripMenuItem_Click", null, EventArgs.Empty);
+                Assert.Equal(new[] { "1.1.1.1:80", "3.3.3.3:80", "4.4.4.4:80", "5.5.5.5:1080" }, Addresses());
+                Call(main, "baddeaduntestedProxiesOnlyToolStripMenuItem_Click", null, EventArgs.Empty);
+                Assert.Equal(new[] { "1.1.1.1:80", "5.5.5.5:1080" }, Addresses());
+                Call(main, "nonGoogleEnabledProxiesToolStripMenuItem_Click", null, EventArgs.Empty);
+                Assert.Equal(new[] { "1.1.1.1:80" }, Addresses());
+                Assert.Equal("1", Get<Label>(main, "lblTotal").Text);
+            }
+        }
+
+        [Fact]
+        public void ColumnClickSortsAndAClickAgainReverses()
+        {
+            Add("1.1.1.1:80", "HTTP", "x", 300);
+            Add("2.2.2.2:80");
+            Add("3.3.3.3:80", "HTTP", "x", 100);
+            using (frmMain main = Open())
+            {
+                Call(main, "lvProxies_ColumnClick", null, new ColumnClickEventArgs(1));
+                Assert.Equal(new[] { "1.1.1.1:80", "3.3.3.3:80", "2.2.2.2:80" }, Addresses());
+                Call(main, "lvProxies_ColumnClick", null, new ColumnClickEventArgs(1));
+                Assert.Equal(new[] { "3.3.3.3:80", "1.1.1.1:80", "2.2.2.2:80" }, Addresses());
+            }
+        }
+
+        [Fact]
+        public void SearchLightsUpTheMatchingRows()
+        {
+            Add("10.0.0.1:80");
+            Add("10.0.0.2:8080");
+            Add("192.168.0.10:3128");
+            using (frmMain main = Open())
+            {
+                Func<string, int, string> lit = (text, type) =>
+                {
+                    Get<TextBox>(main, "txtSearch").Text = text;
+                    Get<ComboBox>(main, "cbSearchType").SelectedIndex = type;
+                    return string.Join(" ", Enumerable.Range(0, 3).Where(i =>
+                    {
+                        RetrieveVirtualItemEventArgs e = new RetrieveVirtualItemEventArgs(i);
+                        Call(main, "lvProxies_RetrieveVirtualItem", null, e);
+                        return e.Item.BackColor == Color.LightGreen;
+                    }));
+                };
+                Assert.Equal("0 2", lit("0.1", 0));
+                Assert.Equal("0 1", lit("10.", 1));
+                Assert.Equal("1", lit(":8080", 2));
+                Assert.Equal("", lit("", 0));
+            }
+        }
+
+        [Fact]
+        public void ListPortsReadsThePortListsAndRejectsBadPorts()
+        {
+            Settings.Default.PortList = "80,8080";
+            Settings.Default.PortListBlacklist = "3128";
+            ListPorts.Ports.Clear();
+            ListPorts.PortsBlacklist.Clear();
+            ListPorts.LoadPorts();
+            Assert.Equal(new ushort[] { 80, 8080 }, ListPorts.Ports);
+            Assert.Equal(new ushort[] { 3128 }, ListPorts.PortsBlacklist);
+            Settings.Default.PortList = "80,99999";
+            Assert.ThrowsAny<OverflowException>(() => ListPorts.LoadPorts());
+            ListPorts.Ports.Clear();
+            ListPorts.PortsBlacklist.Clear();
+        }
+
+        [Fact]
+        public void UrlManagerDatabaseSurvivesTheSettingsString()
+        {
+            Dictionary<string, UrlResult> db = new Dictionary<string, UrlResult> { { "http://a/list", new UrlResult(3, 1) }, { "http://b/?q=x|y", new UrlResult(0, 2) } };
+            Dictionary<string, UrlResult> back = ModuleHandler.StringToDict(ModuleHandler.DictToString(db));
+            Assert.Equal(db.Keys, back.Keys);
+            Assert.Equal(db.Values.Select(r => r.Good + "/" + r.Bad), back.Values.Select(r => r.Good + "/" + r.Bad));
+            UrlResult old = ModuleHandler.StringToDict("5|http://c/" + Environment.NewLine + "x|y|http://d/")["http://c/"];
+            Assert.Equal("5/0", old.Good + "/" + old.Bad);
+            Assert.Equal(0u, ModuleHandler.StringToDict("x|y|http://d/")["http://d/"].Good);
+        }
+
+        [Theory]
+        [InlineData(-1, "never")]
+        [InlineData(30, "under a minute ago")]
+        [InlineData(90, "a minute ago")]
+        [InlineData(600, "10 minutes ago")]
+        [InlineData(3600, "an hour ago")]
+        [InlineData(5 * 3600, "5 hours ago")]
+        [InlineData(30 * 3600, "yesterday")]
+        [InlineData(5 * 86400, "5 days ago")]
+        [InlineData(45 * 86400, "one month ago")]
+        [InlineData(95 * 86400, "3 months ago")]
+        [InlineData(400 * 86400, "one year ago")]
+        [InlineData(800 * 86400, "2 years ago")]
+        public void RelativeDateNamesEachBand(int secondsAgo, string expected)
+        {
+            Assert.Equal(expected, RelativeDate.GetRelativeTime(secondsAgo < 0 ? DateTime.MinValue : DateTime.Now.AddSeconds(-secondsAgo)));
+        }
+
+        [Fact]
+        public void GeoIpLooksUpAKnownAddress()
+        {
+            using (Open())
+            {
+                Country country = frmMain.CountryLookup.getCountry("8.8.8.8");
+                Assert.Equal("US", country.getCode());
+                Assert.Equal("United States", country.getName());
+                Assert.Null(frmMain.CountryLookup.getCountry("10.1.2.3").getCode());
+                Assert.Null(frmMain.CountryLookup.getLocation("8.8.8.8"));
+            }
+        }
+    }
+}

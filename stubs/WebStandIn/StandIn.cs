@@ -120,9 +120,8 @@ namespace WebStandIn
             byte[] body;
             if (path == "/search")
             {
-                string host = headers.Where(h => h.Key.Equals("Host", StringComparison.OrdinalIgnoreCase)).Select(h => h.Value).FirstOrDefault() ?? "127.0.0.1:" + webPort;
                 what = "search";
-                body = Encoding.UTF8.GetBytes(Search(query, host));
+                body = Encoding.UTF8.GetBytes(Search(query));
             }
             else if (file != null && file.StartsWith(pages + Path.DirectorySeparatorChar) && File.Exists(file))
             {
@@ -143,7 +142,8 @@ namespace WebStandIn
         }
 
         // A page of links to each page in the folder whose text contains the q parameter.
-        private string Search(string query, string host)
+        // The links lead to this listener, whatever engine host the request named.
+        private string Search(string query)
         {
             string text = query.Split('&').Where(p => p.StartsWith("q=")).Select(p => WebUtility.UrlDecode(p.Substring(2))).FirstOrDefault() ?? "";
             var html = new StringBuilder("<html><head><title>Search: " + WebUtility.HtmlEncode(text) + "</title></head><body>\n");
@@ -152,7 +152,7 @@ namespace WebStandIn
                 if (File.ReadAllText(file).IndexOf(text, StringComparison.OrdinalIgnoreCase) < 0)
                     continue;
                 string name = file.Substring(pages.Length + 1).Replace(Path.DirectorySeparatorChar, '/');
-                html.AppendFormat("<a href=\"{0}\">{1}</a><br>\n", WebUtility.HtmlEncode("http://" + host + "/" + Uri.EscapeUriString(name)), WebUtility.HtmlEncode(name));
+                html.AppendFormat("<a href=\"{0}\">{1}</a><br>\n", WebUtility.HtmlEncode("http://127.0.0.1:" + webPort + "/" + Uri.EscapeUriString(name)), WebUtility.HtmlEncode(name));
             }
             return html.Append("</body></html>\n").ToString();
         }

@@ -80,7 +80,7 @@ namespace ProxyMultiply.Tests
             Settings.Default.UrlManagerPruneTime = 7;
             using (frmMain main = new frmMain(new Form(), new string[0]))
             {
-                UrlManagerSettings urlSettings = ((ModuleHandler)typeof(frmMain).GetField("_mHandler", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(main)).urlManagerSettings;
+                UrlManagerSettings urlSettings = main.Field<ModuleHandler>("_mHandler").urlManagerSettings;
                 Assert.Equal(fetchUrls, string.Join(" ", Settings.Default.FetchURLs.Cast<string>()));
                 Assert.Equal(db, ModuleHandler.DictToString(urlSettings.database).Replace(Environment.NewLine, " ").Trim());
                 Assert.Equal(days > 7, urlSettings.reset_date.Date == DateTime.Today);
@@ -93,7 +93,7 @@ namespace ProxyMultiply.Tests
             Settings.Default.UrlManagerDb = "1|1|http://b/";
             using (frmMain main = new frmMain(new Form(), new string[0]))
             {
-                ((ToolStripMenuItem)typeof(frmMain).GetField("addonsToolStripMenuItem", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(main)).PerformClick();
+                main.Field<ToolStripMenuItem>("addonsToolStripMenuItem").PerformClick();
                 Form addons = Application.OpenForms.Cast<Form>().Single(f => f.Text == "Add-Ons");
                 Assert.Matches(@"^Proxy Booster \(URL Manager\) [\d.]+ Loaded Search Booster [\d.]+ Loaded$", Text(addons.Controls.OfType<ListView>().Single()));
                 addons.Controls.OfType<Button>().Single().PerformClick();
@@ -110,14 +110,14 @@ namespace ProxyMultiply.Tests
             IWebProxy original = WebRequest.DefaultWebProxy;
             using (StandIn standIn = new StandIn(_dir))
             {
-                standIn.Web(0);
+                int port = standIn.Web(0);
                 // The proxy relays the engines' requests to the stand-in's search page.
                 WebRequest.DefaultWebProxy = new WebProxy("127.0.0.1", standIn.HttpProxy(0, "elite"));
                 try
                 {
                     ModuleHandler handler = new ModuleHandler();
                     handler.SetSearchThreadCount(3);
-                    Assert.Equal(new[] { "http://www.bing.com/list.txt" }, handler.GetSearchResults("1.2.3.4:8080"));
+                    Assert.Equal(new[] { "http://127.0.0.1:" + port + "/list.txt" }, handler.GetSearchResults("1.2.3.4:8080"));
                 }
                 finally
                 {

@@ -68,34 +68,16 @@ namespace ProxyMultiply.Tests
             return "http://127.0.0.1:" + _port + "/" + name;
         }
 
-        private T Field<T>(string name)
-        {
-            return (T)typeof(frmMain).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static).GetValue(_main);
-        }
-
         private void Open()
         {
-            SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
-            _main = new frmMain(new Form(), new[] { "/clear" });
-            _main.Show();
-        }
-
-        private void Until(Func<bool> done)
-        {
-            DateTime end = DateTime.Now.AddSeconds(60);
-            while (!done())
-            {
-                Assert.True(DateTime.Now < end, "timed out; log: " + Field<TextBox>("txtStatusLog").Text);
-                Application.DoEvents();
-                Thread.Sleep(10);
-            }
+            _main = Window.OpenShown("/clear");
         }
 
         /// <summary>Clicks Start and waits until the harvest is over (Start enabled again).</summary>
         private void Start()
         {
-            Field<ToolStripMenuItem>("startToolStripMenuItem").PerformClick();
-            Until(() => Field<ToolStripMenuItem>("startToolStripMenuItem").Enabled);
+            _main.Field<ToolStripMenuItem>("startToolStripMenuItem").PerformClick();
+            _main.Until(() => _main.Field<ToolStripMenuItem>("startToolStripMenuItem").Enabled);
         }
 
         private static string[] Addresses()
@@ -119,7 +101,7 @@ namespace ProxyMultiply.Tests
             Open();
             Start();
             Assert.Equal(new[] { "1.0.0.1:8080", "1.0.0.3:8080", "2.0.0.1:8080", "3.0.0.1:8080", "3.0.0.2:8080", "3.0.0.3:8080" }, Addresses());
-            Assert.Contains("Fetched a total of 6 proxies from the URLs.", Field<TextBox>("txtStatusLog").Text);
+            Assert.Contains("Fetched a total of 6 proxies from the URLs.", _main.Field<TextBox>("txtStatusLog").Text);
         }
 
         [Fact]
@@ -132,8 +114,8 @@ namespace ProxyMultiply.Tests
             Settings.Default.ScrapeOnly = false;
             Start(); // searches for 198.51.100.1:8080, then for 198.51.100.2:8080, then runs out
             Assert.Equal(new[] { "198.51.100.1:8080", "198.51.100.2:8080" }, Addresses());
-            Assert.Equal("1 URLs found for proxy fetching", Field<frmSearchURLView>("searchURLs").Text);
-            Assert.Contains("There are no more proxies to search the web with.", Field<TextBox>("txtStatusLog").Text);
+            Assert.Equal("1 URLs found for proxy fetching", _main.Field<frmSearchURLView>("searchURLs").Text);
+            Assert.Contains("There are no more proxies to search the web with.", _main.Field<TextBox>("txtStatusLog").Text);
         }
 
         [Fact]
@@ -157,12 +139,12 @@ namespace ProxyMultiply.Tests
             {
                 Settings.Default.FetchURLs.Add("http://127.0.0.1:" + ((IPEndPoint)held.LocalEndpoint).Port + "/held");
                 Open();
-                Field<ToolStripMenuItem>("startToolStripMenuItem").PerformClick();
-                Field<ToolStripMenuItem>("stopToolStripMenuItem").PerformClick();
+                _main.Field<ToolStripMenuItem>("startToolStripMenuItem").PerformClick();
+                _main.Field<ToolStripMenuItem>("stopToolStripMenuItem").PerformClick();
                 release.Set();
-                Until(() => Field<ToolStripMenuItem>("startToolStripMenuItem").Enabled);
+                _main.Until(() => _main.Field<ToolStripMenuItem>("startToolStripMenuItem").Enabled);
                 Assert.Empty(ListProxies.Proxies);
-                Assert.False(Field<ToolStripMenuItem>("stopToolStripMenuItem").Enabled);
+                Assert.False(_main.Field<ToolStripMenuItem>("stopToolStripMenuItem").Enabled);
             }
             finally
             {

@@ -37,16 +37,6 @@ namespace ProxyMultiply.Tests
             return new frmMain(new Form(), args);
         }
 
-        private static object Call(object target, string name, params object[] args)
-        {
-            return typeof(frmMain).GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(target, args);
-        }
-
-        private static T Get<T>(object target, string name)
-        {
-            return (T)typeof(frmMain).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(target);
-        }
-
         private static string[] Addresses()
         {
             return ListProxies.Proxies.Select(p => p.Address).ToArray();
@@ -69,12 +59,12 @@ namespace ProxyMultiply.Tests
         {
             Settings.Default.ProxyList.AddRange(new[] { "10.0.0.1:80", "10.0.0.2:8080" });
             using (frmStartup startup = new frmStartup(new string[0]))
-            using (frmMain main = Application.OpenForms.OfType<frmMain>().Single(f => Get<Form>(f, "CallingForm") == startup))
+            using (frmMain main = Application.OpenForms.OfType<frmMain>().Single(f => f.Field<Form>("CallingForm") == startup))
             {
                 Assert.False(startup.Visible);
                 Assert.True(main.Visible);
                 Assert.Equal(new[] { "10.0.0.1:80", "10.0.0.2:8080" }, Addresses());
-                Assert.Contains("Loaded 2 proxies from your last session.", Get<TextBox>(main, "txtStatusLog").Text);
+                Assert.Contains("Loaded 2 proxies from your last session.", main.Field<TextBox>("txtStatusLog").Text);
             }
         }
 
@@ -95,11 +85,11 @@ namespace ProxyMultiply.Tests
         {
             using (frmMain main = Open())
             {
-                Assert.Equal(2, Call(main, "ImportProxies", WriteFile("a.txt", "1.2.3.4:80", "junk", "1.2.3.4:80", "5.6.7.8:3128")));
-                Assert.Equal(1, Call(main, "ImportProxies", WriteFile("b.csv", "\"Proxy\",\"Speed (milliseconds)\"", "\"9.9.9.9:8080\",\"120\",\"HTTP\"")));
+                Assert.Equal(2, main.Call("ImportProxies", WriteFile("a.txt", "1.2.3.4:80", "junk", "1.2.3.4:80", "5.6.7.8:3128")));
+                Assert.Equal(1, main.Call("ImportProxies", WriteFile("b.csv", "\"Proxy\",\"Speed (milliseconds)\"", "\"9.9.9.9:8080\",\"120\",\"HTTP\"")));
                 Assert.Equal(new[] { "1.2.3.4:80", "5.6.7.8:3128", "9.9.9.9:8080" }, Addresses());
-                Assert.Contains("Imported 1 proxies from b.csv.", Get<TextBox>(main, "txtStatusLog").Text);
-                Assert.Equal("3", Get<Label>(main, "lblTotal").Text);
+                Assert.Contains("Imported 1 proxies from b.csv.", main.Field<TextBox>("txtStatusLog").Text);
+                Assert.Equal("3", main.Field<Label>("lblTotal").Text);
             }
         }
 
@@ -123,7 +113,7 @@ namespace ProxyMultiply.Tests
             AddKinds();
             string file = Path.Combine(_dir, "out.txt");
             using (frmMain main = Open())
-                Call(main, "ExportProxies", kind, file);
+                main.Call("ExportProxies", kind, file);
             Assert.Equal(expected.Split(' '), File.ReadAllLines(file));
         }
 
@@ -133,8 +123,8 @@ namespace ProxyMultiply.Tests
             AddKinds();
             using (frmMain main = Open())
             {
-                Call(main, "ExportProxies", "Elite", Path.Combine(_dir, "out.csv"));
-                Call(main, "ExportProxies", "All kinds separately", Path.Combine(_dir, "all.txt"));
+                main.Call("ExportProxies", "Elite", Path.Combine(_dir, "out.csv"));
+                main.Call("ExportProxies", "All kinds separately", Path.Combine(_dir, "all.txt"));
             }
             string[] csv = File.ReadAllLines(Path.Combine(_dir, "out.csv"));
             Assert.Equal("\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Region\",\"City\",\"Status\",\"Last Checked\"", csv[0]);
@@ -154,19 +144,19 @@ namespace ProxyMultiply.Tests
             Add("5.5.5.5:1080", "SOCKS5", "SOCKS5: OK ");
             using (frmMain main = Open())
             {
-                ListViewFlickerFree list = Get<ListViewFlickerFree>(main, "lvProxies");
+                ListViewFlickerFree list = main.Field<ListViewFlickerFree>("lvProxies");
                 main.Show();
-                Call(main, "UpdateTotalProxyCount");
+                main.Call("UpdateTotalProxyCount");
                 list.SelectedIndices.Add(1);
-                Call(main, "CopySelectedProxies");
+                main.Call("CopySelectedProxies");
                 Assert.Equal("2.2.2.2:80", Clipboard.GetText().Trim());
-                Call(main, "selectedProxiesOnlyToolStripMenuItem_Click", null, EventArgs.Empty);
+                main.Call("selectedProxiesOnlyToolStripMenuItem_Click", null, EventArgs.Empty);
                 Assert.Equal(new[] { "1.1.1.1:80", "3.3.3.3:80", "4.4.4.4:80", "5.5.5.5:1080" }, Addresses());
-                Call(main, "baddeaduntestedProxiesOnlyToolStripMenuItem_Click", null, EventArgs.Empty);
+                main.Call("baddeaduntestedProxiesOnlyToolStripMenuItem_Click", null, EventArgs.Empty);
                 Assert.Equal(new[] { "1.1.1.1:80", "5.5.5.5:1080" }, Addresses());
-                Call(main, "nonGoogleEnabledProxiesToolStripMenuItem_Click", null, EventArgs.Empty);
+                main.Call("nonGoogleEnabledProxiesToolStripMenuItem_Click", null, EventArgs.Empty);
                 Assert.Equal(new[] { "1.1.1.1:80" }, Addresses());
-                Assert.Equal("1", Get<Label>(main, "lblTotal").Text);
+                Assert.Equal("1", main.Field<Label>("lblTotal").Text);
             }
         }
 
@@ -178,9 +168,9 @@ namespace ProxyMultiply.Tests
             Add("3.3.3.3:80", "HTTP", "x", 100);
             using (frmMain main = Open())
             {
-                Call(main, "lvProxies_ColumnClick", null, new ColumnClickEventArgs(1));
+                main.Call("lvProxies_ColumnClick", null, new ColumnClickEventArgs(1));
                 Assert.Equal(new[] { "1.1.1.1:80", "3.3.3.3:80", "2.2.2.2:80" }, Addresses());
-                Call(main, "lvProxies_ColumnClick", null, new ColumnClickEventArgs(1));
+                main.Call("lvProxies_ColumnClick", null, new ColumnClickEventArgs(1));
                 Assert.Equal(new[] { "3.3.3.3:80", "1.1.1.1:80", "2.2.2.2:80" }, Addresses());
             }
         }
@@ -195,12 +185,12 @@ namespace ProxyMultiply.Tests
             {
                 Func<string, int, string> lit = (text, type) =>
                 {
-                    Get<TextBox>(main, "txtSearch").Text = text;
-                    Get<ComboBox>(main, "cbSearchType").SelectedIndex = type;
+                    main.Field<TextBox>("txtSearch").Text = text;
+                    main.Field<ComboBox>("cbSearchType").SelectedIndex = type;
                     return string.Join(" ", Enumerable.Range(0, 3).Where(i =>
                     {
                         RetrieveVirtualItemEventArgs e = new RetrieveVirtualItemEventArgs(i);
-                        Call(main, "lvProxies_RetrieveVirtualItem", null, e);
+                        main.Call("lvProxies_RetrieveVirtualItem", null, e);
                         return e.Item.BackColor == Color.LightGreen;
                     }));
                 };

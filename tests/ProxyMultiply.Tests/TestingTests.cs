@@ -83,37 +83,14 @@ namespace ProxyMultiply.Tests
 
         private void Open(params string[] args)
         {
-            SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
-            _main = new frmMain(new Form(), new[] { "/clear" }.Concat(args).ToArray());
-            _main.Show();
-        }
-
-        private T Field<T>(string name)
-        {
-            return (T)typeof(frmMain).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(_main);
-        }
-
-        private void Until(Func<bool> done)
-        {
-            DateTime end = DateTime.Now.AddSeconds(60);
-            while (!done())
-            {
-                Assert.True(DateTime.Now < end, "timed out; log: " + Field<TextBox>("txtStatusLog").Text);
-                Application.DoEvents();
-                Thread.Sleep(10);
-            }
-        }
-
-        private void Call(string name, params object[] args)
-        {
-            typeof(frmMain).GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(_main, args);
+            _main = Window.OpenShown(new[] { "/clear" }.Concat(args).ToArray());
         }
 
         /// <summary>Runs a handler of frmMain and waits until the testing session is over.</summary>
         private void Run(string handler)
         {
-            Call(handler, null, EventArgs.Empty);
-            Until(() => Field<bool>("_AbortTesting"));
+            _main.Call(handler, null, EventArgs.Empty);
+            _main.Until(() => _main.Field<bool>("_AbortTesting"));
         }
 
         private static void Add(params string[] addresses)
@@ -148,7 +125,7 @@ namespace ProxyMultiply.Tests
             Assert.True(Get(_socks4).Speed > 0 && Get(_socks5).Speed > 0 && Get(_dead).Speed == 0);
             Assert.True(ListProxies.Proxies.All(p => DateTime.Now - p.LastChecked < TimeSpan.FromMinutes(1)));
             Assert.Equal(new[] { _dead }, DeadFile());
-            Until(() => Field<Label>("lblWorking").Text == "2" && Field<Label>("lblSocks").Text == "2");
+            _main.Until(() => _main.Field<Label>("lblWorking").Text == "2" && _main.Field<Label>("lblSocks").Text == "2");
         }
 
         [Fact]
@@ -156,8 +133,8 @@ namespace ProxyMultiply.Tests
         {
             Open();
             Add(_socks4, _socks5, _dead);
-            Call("UpdateTotalProxyCount");
-            Field<ListViewFlickerFree>("lvProxies").SelectedIndices.Add(1);
+            _main.Call("UpdateTotalProxyCount");
+            _main.Field<ListViewFlickerFree>("lvProxies").SelectedIndices.Add(1);
             Run("lvContextTest_Click");
             Assert.Equal(" SOCKS5 ", Types(_socks4, _socks5, _dead));
         }
@@ -218,7 +195,7 @@ namespace ProxyMultiply.Tests
             Open();
             Add(_socks5, _dead);
             Run("tmrAutomation_Tick");
-            Until(() => File.Exists(args) && Field<TextBox>("txtStatusLog").Text.Contains("File executed post-automation successfully."));
+            _main.Until(() => File.Exists(args) && _main.Field<TextBox>("txtStatusLog").Text.Contains("File executed post-automation successfully."));
             Assert.Equal("-" + _socks5 + " -" + _dead, File.ReadAllText(args).Trim());
             string[] lines = File.ReadAllLines(Path.Combine(_dir, txt ? "auto.txt" : "auto.csv"));
             if (txt)

@@ -55,11 +55,13 @@ namespace IPProxyScraper.Tests
         {
             _pages["/a.html"] = "<p>1.2.3.4:80</p>";
             _pages["/b.html"] = "<tr><td>5.6.7.8</td><td>3128</td></tr>";
-            string a = Url("/a.html"), dead = Url("/dead.html"), b = Url("/b.html");
+            _pages["/none.html"] = "<p>no proxies today</p>";
+            string a = Url("/a.html"), none = Url("/none.html"), dead = Url("/dead.html"), b = Url("/b.html");
             using (var form = new Form1())
             {
                 form.Show();
-                form.UrlsBox.Text = a + "\r\n" + dead + "\r\n" + b;
+                // The page without proxies clears Scrape's buffer; a's lines stay all the same.
+                form.UrlsBox.Text = a + "\r\n" + none + "\r\n" + dead + "\r\n" + b;
                 form.ScrapeButton.PerformClick();
                 var until = DateTime.Now.AddMinutes(2);
                 while (!form.ScrapeButton.Enabled && DateTime.Now < until)
@@ -68,7 +70,7 @@ namespace IPProxyScraper.Tests
                     Thread.Sleep(20);
                 }
                 Assert.Equal(new[] { "1.2.3.4:80", "5.6.7.8:3128" }, form.ProxiesBox.Lines);
-                Assert.Equal(new[] { "NoSuccess: 1", "SuccessWebsites:", a, b, "NoSuccessWebsites:", dead }, form.OutcomeBox.Lines);
+                Assert.Equal(new[] { "NoSuccess: 2", "SuccessWebsites:", a, b, "NoSuccessWebsites:", none, dead }, form.OutcomeBox.Lines);
             }
         }
 

@@ -69,12 +69,12 @@ namespace ProxyChecker.Tests
         public void OwnFileKeepsOnlyTheWorkingProxies(string type)
         {
             string good = "127.0.0.1:" + (type == "1" ? standIn.HttpProxy(0, "elite") : type == "2" ? standIn.Socks4(0) : standIn.Socks5(0));
-            // A line that does not parse throws no HttpException for SOCKS5, so it is left out there.
-            File.WriteAllText(Path.Combine(dir, "mine.txt"), Dead() + "\n" + good + (type == "3" ? "" : "\nnot a proxy"));
-            string output = Run(Full, "4\n10\n3\n" + type + "\nmine.txt\n");
+            // A line that does not parse is counted dead, and the check goes on to the next lines.
+            File.WriteAllText(Path.Combine(dir, "mine.txt"), "not a proxy\n" + good + "\n" + Dead());
+            string output = Run(Full, "1\n10\n3\n" + type + "\nmine.txt\n");
             Assert.Equal(new[] { good }, Working());
             Assert.Contains("dead - 127.0.0.1:", output);
-            Assert.Equal(type != "3", output.Contains("dead - not a proxy"));
+            Assert.Contains("dead - not a proxy", output);
         }
 
         [Theory]

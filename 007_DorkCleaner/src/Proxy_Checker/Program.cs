@@ -142,7 +142,7 @@ namespace Proxy_Checker
                     writer.AppendToFile(proxy);
                     Interlocked.Increment(ref working);
                 }
-                catch (HttpException e)
+                catch (Exception e)
                 {
                     Console.ForegroundColor = ConsoleColor.Red;
                     Console.WriteLine("dead - " + proxy + e.Message);
@@ -248,23 +248,22 @@ namespace Proxy_Checker
                         if (choice1 == 1)
                         {
                             CheckProxyHTTP(proxy);
-                            // The title is built before `tested` is incremented and without
-                            // synchronization, so the count shown can trail by the number of
-                            // checks in flight.
-                            Console.Title = "ProxyChecker | By JaneDoe | Tested: " + tested + "/" + proxyList.Count + " Working: " + working + " Dead: " + dead;
+                            // `tested` is incremented before the title is built, so it counts
+                            // this check too.
                             Interlocked.Increment(ref tested);
+                            Console.Title = "ProxyChecker | By JaneDoe | Tested: " + tested + "/" + proxyList.Count + " Working: " + working + " Dead: " + dead;
                         }
                         else if (choice1 == 2)
                         {
                             CheckProxySocks4(proxy);
-                            Console.Title = "ProxyChecker | By JaneDoe | Tested: " + tested + "/" + proxyList.Count + " Working: " + working + " Dead: " + dead;
                             Interlocked.Increment(ref tested);
+                            Console.Title = "ProxyChecker | By JaneDoe | Tested: " + tested + "/" + proxyList.Count + " Working: " + working + " Dead: " + dead;
                         }
                         else if (choice1 == 3)
                         {
                             CheckProxySocks5(proxy);
-                            Console.Title = "ProxyChecker | By JaneDoe | Tested: " + tested + "/" + proxyList.Count + " Working: " + working + " Dead: " + dead;
                             Interlocked.Increment(ref tested);
+                            Console.Title = "ProxyChecker | By JaneDoe | Tested: " + tested + "/" + proxyList.Count + " Working: " + working + " Dead: " + dead;
                         }
                     });
                 }

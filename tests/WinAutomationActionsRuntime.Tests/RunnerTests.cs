@@ -1,5 +1,6 @@
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using WinAutomation.Actions.Runtime;
 using Xunit;
 
@@ -48,7 +49,8 @@ public class RunnerTests
     {
         string dir = CopyExe(), output, error;
         Assert.Equal(1, Run(dir, "2 x", out output, out error));
-        Assert.Equal("Error in action Add numbers: 'x' is not a number", error.Trim());
+        // Mono's X11 driver may warn first ("Could not set X locale modifiers"): the action's error is the last line.
+        Assert.Equal("Error in action Add numbers: 'x' is not a number", error.Trim().Split('\n').Last());
         Assert.Equal("", output.Trim());
         Directory.Delete(dir, true);
     }

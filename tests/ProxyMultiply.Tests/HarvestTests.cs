@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -21,8 +22,8 @@ namespace ProxyMultiply.Tests
     /// </summary>
     public class HarvestTests : IDisposable
     {
-        // The search engines' hosts are unreachable here: searches for this test's addresses (198.51.100.*)
-        // go to the stand-in's /search instead.
+        // The search engines' hosts are unreachable here: searches for this test's addresses (198.51.100.* and
+        // the local proxy's) go to the stand-in's /search instead.
         private sealed class ToStandInSearch : IWebRequestCreate
         {
             public static int Port;
@@ -31,8 +32,11 @@ namespace ProxyMultiply.Tests
 
         static HarvestTests()
         {
-            WebRequest.RegisterPrefix("http://www.bing.com/search?q=198.51.100.", new ToStandInSearch());
-            WebRequest.RegisterPrefix("http://search.aol.com/aol/search?q=198.51.100.", new ToStandInSearch());
+            foreach (string address in new[] { "198.51.100.", "127.0.0.1" })
+            {
+                WebRequest.RegisterPrefix("http://www.bing.com/search?q=" + address, new ToStandInSearch());
+                WebRequest.RegisterPrefix("http://search.aol.com/aol/search?q=" + address, new ToStandInSearch());
+            }
         }
 
         private readonly string _pages = Path.Combine(Path.GetTempPath(), "pm-harvest-" + Guid.NewGuid().ToString("N"));
@@ -58,7 +62,8 @@ namespace ProxyMultiply.Tests
                 _main.Dispose();
             _standIn.Dispose();
             ListProxies.ClearProxyList();
-            Settings.Default.Reload();
+            // Configure saved the settings: back to the defaults.
+            Settings.Default.Reset();
             Directory.Delete(_pages, true);
         }
 
@@ -97,8 +102,23 @@ namespace ProxyMultiply.Tests
             Settings.Default.CrawlRecursive = Settings.Default.LimitProxiesPerUrl = Settings.Default.PortWhitelist = true;
             Settings.Default.LimitProxiesPerUrlNumber = 3;
             Settings.Default.AcceptAllPorts = false;
-            Settings.Default.PortList = "8080";
+            Settings.Default.PortList = "8080,3128";
             Open();
+            // Configure, where the port list is cut down to 8080 and saved: this harvest already keeps to it.
+            System.Windows.Forms.Timer configure = new System.Windows.Forms.Timer { Interval = 50 };
+            configure.Tick += (s, e) =>
+            {
+                frmSettings settings = Application.OpenForms.OfType<frmSettings>().FirstOrDefault();
+                if (settings == null)
+                    return;
+                configure.Stop();
+                ((Dictionary<string, Control>)typeof(frmSettings).GetField("_editors", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(settings))["PortList"].Text = "8080";
+                ((Button)settings.AcceptButton).PerformClick();
+            };
+            configure.Start();
+            _main.Field<ToolStripMenuItem>("settingsToolStripMenuItem").PerformClick();
+            configure.Dispose();
+            Assert.Equal(new ushort[] { 8080 }, ListPorts.Ports);
             Start();
             Assert.Equal(new[] { "1.0.0.1:8080", "1.0.0.3:8080", "2.0.0.1:8080", "3.0.0.1:8080", "3.0.0.2:8080", "3.0.0.3:8080" }, Addresses());
             Assert.Contains("Fetched a total of 6 proxies from the URLs.", _main.Field<TextBox>("txtStatusLog").Text);
@@ -107,13 +127,14 @@ namespace ProxyMultiply.Tests
         [Fact]
         public void GetMoreProxiesCrawlsTheLinksASearchPageReturns()
         {
-            Page("s1.html", "198.51.100.1:8080 was seen with 198.51.100.2:8080");
-            ListProxies.TryAddProxy("198.51.100.1:8080");
+            string local = "127.0.0.1:" + _standIn.Socks5(0);
+            Settings.Default.FetchURLs.Add(Page("leech.txt", local));
+            Page("s1.html", local + " was seen with 198.51.100.2:8080");
+            Settings.Default.ScrapeOnly = Settings.Default.ScrapeProxiesAfterInitialScrape = false;
             Open();
-            Start(); // the first harvest, with no leech URLs
-            Settings.Default.ScrapeOnly = false;
-            Start(); // searches for 198.51.100.1:8080, then for 198.51.100.2:8080, then runs out
-            Assert.Equal(new[] { "198.51.100.1:8080", "198.51.100.2:8080" }, Addresses());
+            Start(); // the first harvest and its clean-up test, which the working local proxy passes; then Start is free again
+            Start(); // searches for the local proxy, then for 198.51.100.2:8080, then runs out
+            Assert.Equal(new[] { local, "198.51.100.2:8080" }, Addresses());
             Assert.Equal("1 URLs found for proxy fetching", _main.Field<frmSearchURLView>("searchURLs").Text);
             Assert.Contains("There are no more proxies to search the web with.", _main.Field<TextBox>("txtStatusLog").Text);
         }

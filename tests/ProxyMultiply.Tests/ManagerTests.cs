@@ -76,7 +76,9 @@ namespace ProxyMultiply.Tests
             using (Open("/input=" + input))
                 Assert.Equal(new[] { "1.2.3.4:80", "5.6.7.8:3128", "10.0.0.9:80" }, Addresses());
             ListProxies.ClearProxyList();
-            using (Open("/clear", "/input=" + input))
+            // A CSV file, as the export writes it: its first column.
+            string csv = WriteFile("in.csv", "\"Proxy\",\"Speed (milliseconds)\"", "\"1.2.3.4:80\",\"120\"", "\"5.6.7.8:3128\",\"0\"");
+            using (Open("/clear", "/input=" + csv))
                 Assert.Equal(new[] { "1.2.3.4:80", "5.6.7.8:3128" }, Addresses());
         }
 
@@ -172,6 +174,26 @@ namespace ProxyMultiply.Tests
                 Assert.Equal(new[] { "1.1.1.1:80", "3.3.3.3:80", "2.2.2.2:80" }, Addresses());
                 main.Call("lvProxies_ColumnClick", null, new ColumnClickEventArgs(1));
                 Assert.Equal(new[] { "3.3.3.3:80", "1.1.1.1:80", "2.2.2.2:80" }, Addresses());
+            }
+        }
+
+        [Fact]
+        public void ProxyTypeMenuChecksOnlyTheChosenAnonymityItem()
+        {
+            string[] items = { "anonProxiesOnly", "eliteProxiesOnly", "transparentProxiesOnlyToolStripMenuItem" };
+            using (frmMain main = Open())
+            {
+                main.Show();
+                Func<string, string> choose = item =>
+                {
+                    main.Field<ToolStripMenuItem>(item).PerformClick();
+                    main.Call("toolStripMenuAutomation_MouseDown", null, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0));
+                    main.Field<ContextMenuStrip>("contextMenuStripGetProxies").Close();
+                    return string.Join(" ", items.Where(i => main.Field<ToolStripMenuItem>(i).Checked));
+                };
+                Assert.Equal("eliteProxiesOnly", choose("eliteProxiesOnly"));
+                Assert.Equal("transparentProxiesOnlyToolStripMenuItem", choose("transparentProxiesOnlyToolStripMenuItem"));
+                Assert.Equal("anonProxiesOnly", choose("anonProxiesOnly"));
             }
         }
 

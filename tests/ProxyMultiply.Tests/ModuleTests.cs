@@ -71,10 +71,10 @@ namespace ProxyMultiply.Tests
 
         [Theory]
         [InlineData(10, "http://a/", "0|0|http://a/")]
-        [InlineData(1, "http://a/ http://c/", "2|0|http://a/ 0|3|http://c/")]
+        [InlineData(1, "http://a/ http://c/ http://c/", "2|0|http://a/ 0|3|http://c/")]
         public void MaintenancePrunesBadLeechUrlsOnceThePruneTimeHasPassed(int days, string fetchUrls, string db)
         {
-            Settings.Default.FetchURLs.AddRange(new[] { "http://a/", "http://c/" });
+            Settings.Default.FetchURLs.AddRange(new[] { "http://a/", "http://c/", "http://c/" });
             Settings.Default.UrlManagerDb = "2|0|http://a/" + Environment.NewLine + "0|3|http://c/";
             Settings.Default.UrlManagerDate = DateTime.Now.AddDays(-days);
             Settings.Default.UrlManagerPruneTime = 7;

@@ -26,13 +26,14 @@ namespace ProxyMultiply.Tests
         private readonly StandIn _standIn;
         private readonly TcpListener _both = new TcpListener(IPAddress.Loopback, 0);
         private readonly string _socks4, _socks5, _socks45, _dead;
+        private readonly int _web;
         private frmMain _main;
 
         public TestingTests()
         {
             Directory.CreateDirectory(_dir);
             _standIn = new StandIn(_dir);
-            _standIn.Web(0);
+            _web = _standIn.Web(0);
             int socks4 = _standIn.Socks4(0), socks5 = _standIn.Socks5(0);
             _both.Start();
             Task.Run(() => Relay(socks4, socks5));
@@ -162,19 +163,24 @@ namespace ProxyMultiply.Tests
         }
 
         [Fact]
-        public void OutputSwitchWritesTheListAndExitSwitchCloses()
+        public void GetProxiesSwitchHarvestsAfterTheLastSessionAndOutputAndExitSwitchesWriteAndClose()
         {
-            string output = Path.Combine(_dir, "out.csv");
+            string output = Path.Combine(_dir, "out.csv"), leech = "http://127.0.0.1:" + _web + "/", log = Path.Combine(_dir, "command-line-log.txt");
+            File.WriteAllText(Path.Combine(_dir, "list.txt"), _socks5 + " " + _dead);
+            File.WriteAllText(Path.Combine(_dir, "bl.txt"), _socks4);
+            Settings.Default.FetchURLs.AddRange(new[] { leech + "list.txt", leech + "bl.txt" });
+            Settings.Default.BlacklistURLs.Add(leech + "bl.txt");
+            Settings.Default.ProxyList.Add(_socks45);
+            Settings.Default.AutoDeleteDeadProxies = true;
             Environment.CurrentDirectory = _dir;
-            Open("/output=" + output, "/exit");
-            Add(_socks5, _dead);
-            Run("testAllProxiesToolStripMenuItem_Click");
+            // The harvest's test deletes the dead proxy while the list is painted, then the window writes the list and closes.
+            _main = Window.OpenShown("/getproxies", "/output=" + output, "/exit");
+            _main.Until(() => _main.IsDisposed);
             string[] lines = File.ReadAllLines(output);
             Assert.Equal("\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Status\",\"Last Checked\"", lines[0]);
-            Assert.StartsWith("\"" + _socks5 + "\",\"" + Get(_socks5).Speed + "\",\"SOCKS5\",\"\",\"SOCKS5: OK!\",", lines[1]);
-            Assert.StartsWith("\"" + _dead + "\",\"0\",\"N/A\",", lines[2]);
-            Assert.True(_main.IsDisposed);
-            Assert.Contains("/exit", File.ReadAllText(Path.Combine(_dir, "command-line-log.txt")));
+            Assert.Equal(new[] { _socks45, _socks5 }, lines.Skip(1).Select(l => l.Split(',')[0].Trim('"')));
+            Assert.StartsWith("\"" + _socks5 + "\",\"" + Get(_socks5).Speed + "\",\"SOCKS5\",\"\",\"SOCKS5: OK!\",", lines[2]);
+            Assert.Matches("/exit(.|\n)*Loaded 1 proxies from your last session(.|\n)*Fetching proxies from 2 URLs(.|\n)*Fetched a total of 2 proxies", File.ReadAllText(log));
         }
 
         [Theory]

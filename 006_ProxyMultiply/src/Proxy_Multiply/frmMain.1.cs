@@ -279,6 +279,10 @@ namespace Proxy_Multiply
                 settings.ShowDialog();
             _originalDeadProxyDeleteValue = Properties.Settings.Default.AutoDeleteDeadProxies;
             ListProxies.LoadSavedStringLists();
+            // LoadPorts appends, so the lists are emptied before they take the saved ports.
+            ListPorts.Ports.Clear();
+            ListPorts.PortsBlacklist.Clear();
+            ListPorts.LoadPorts();
         }
 
         private void helpToolStripMenuItem_Click(object sender, EventArgs e)

@@ -212,12 +212,15 @@ namespace Proxy_Multiply
                             m.IsBodyHtml = true;
                             m.Body = sb.ToString();
 
-                            // The attachment keeps the file open until the message is disposed by
-                            // the enclosing using.
-                            m.Attachments.Add(new Attachment(sProxiesPath));
+                            // The attachment keeps the file open until it is disposed, once the
+                            // message is sent (disposing the message alone leaves it open on Mono).
+                            using (Attachment attachment = new Attachment(sProxiesPath))
+                            {
+                                m.Attachments.Add(attachment);
 
-                            // send it to the smtp server
-                            sc.Send(m);
+                                // send it to the smtp server
+                                sc.Send(m);
+                            }
                         }
                     }
 

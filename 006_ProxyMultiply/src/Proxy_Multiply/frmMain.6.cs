@@ -60,12 +60,11 @@ namespace Proxy_Multiply
             proxiesForNhSeo.Checked = Settings.Default.HTTP_CheckAnon &&
             Settings.Default.HTTP_AutoDeleteUnknown && Settings.Default.HTTP_AutoDeleteTrans;
             // Each anonymity item is checked from its own mix of the delete flags, and the mixes
-            // can overlap. For example, with Anon, Unknown and Trans all set, both the elite and
-            // transparent items show as checked.
+            // exclude each other, so at most one of the three shows as checked.
             anonProxiesOnly.Checked = Settings.Default.HTTP_CheckAnon && !Settings.Default.HTTP_AutoDeleteAnon && Settings.Default.HTTP_AutoDeleteUnknown &&
             Settings.Default.HTTP_AutoDeleteTrans;
             transparentProxiesOnlyToolStripMenuItem.Checked = Settings.Default.HTTP_CheckAnon && Settings.Default.HTTP_AutoDeleteAnon &&
-               Settings.Default.HTTP_AutoDeleteUnknown;
+               Settings.Default.HTTP_AutoDeleteUnknown && !Settings.Default.HTTP_AutoDeleteTrans;
             eliteProxiesOnly.Checked = Settings.Default.HTTP_CheckAnon && Settings.Default.HTTP_AutoDeleteAnon &&
             Settings.Default.HTTP_AutoDeleteUnknown && Settings.Default.HTTP_AutoDeleteTrans;
 

@@ -71,6 +71,9 @@ namespace Proxy_Multiply
                     AutomationStatus = AutomationEnum.TestingProxies;
                     _initialScrape = false;
                 }
+                // The crawl is over: the test's completion enables the buttons, and sets this
+                // false again only to fetch more.
+                _AbortFetching = true;
                 TestAllProxies();
                 // TestAllProxies sets _AbortTesting false once a test is under way.
                 if (!_AbortTesting)

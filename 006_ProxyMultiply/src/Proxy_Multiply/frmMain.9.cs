@@ -20,7 +20,8 @@ namespace Proxy_Multiply
                 return;
             List<string> badUrls = _mHandler.GetBadUrls();
             foreach (string url in badUrls)
-                Properties.Settings.Default.FetchURLs.Remove(url);
+                while (Properties.Settings.Default.FetchURLs.Contains(url))
+                    Properties.Settings.Default.FetchURLs.Remove(url);
             _mHandler.ResetDb();
             urlSettings.reset_date = DateTime.Now;
             AddStatusText("URL Manager: removed " + badUrls.Count + " leech URLs below the keep threshold of " + urlSettings.prune_threshold + "%.");

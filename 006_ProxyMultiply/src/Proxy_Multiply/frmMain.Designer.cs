@@ -211,7 +211,10 @@ namespace Proxy_Multiply
             tmrWebBrowser = new Timer(components) { Interval = 5000 };
             tmrWebBrowser.Tick += tmrWebBrowser_Tick;
             timer1 = new Timer(components);
-            notifyIcon = new NotifyIcon(components) { Icon = Properties.Resources.AppIcon, Text = "Proxy Multiply" };
+            // Added to the container by hand, so the window's Dispose takes the icon down: Mono's
+            // NotifyIcon(IContainer) leaves it out, and its finalizer fails once the program ends.
+            notifyIcon = new NotifyIcon { Icon = Properties.Resources.AppIcon, Text = "Proxy Multiply" };
+            components.Add(notifyIcon);
             notifyIcon.BalloonTipClicked += notifyIcon_BalloonTipClicked;
             notifyIcon.Click += notifyIcon_Click;
             wbProxies = new WebBrowser { Visible = false, Size = new Size(1, 1) };

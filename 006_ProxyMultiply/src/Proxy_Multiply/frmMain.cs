@@ -218,8 +218,6 @@ namespace Proxy_Multiply
                 {
                     _CommandLineParams += s + " ";
 
-                    if (s.Equals("/getproxies", StringComparison.OrdinalIgnoreCase))
-                        startToolStripMenuItem_Click(null, null);
                     if (s.Equals("/exit", StringComparison.OrdinalIgnoreCase))
                         _CommandLineExitAfterTesting = true;
                     if (s.StartsWith("/min", StringComparison.OrdinalIgnoreCase))
@@ -237,8 +235,10 @@ namespace Proxy_Multiply
                             {
                                 string[] proxies = File.ReadAllLines(tempFilePath);
                                 int tempCounter = 0;
-                                foreach (string proxy in proxies)
+                                foreach (string line in proxies)
                                 {
+                                    // A CSV line's first column holds the address, as Import takes it.
+                                    string proxy = line.Split(',')[0].Trim().Trim('"');
                                     if (IsValidProxy(proxy) && ListProxies.TryAddProxy(proxy)) tempCounter++;
                                 }
                                 AddStatusText("Loaded " + tempCounter + " proxies from your command line specified input file.");
@@ -312,6 +312,9 @@ namespace Proxy_Multiply
             {
                 ListPorts.LoadPorts();
                 LoadAppSettings();
+                // The harvest starts once the ports, the saved lists and the last session's proxies are loaded.
+                if (args != null && Array.Exists(args, s => s.Equals("/getproxies", StringComparison.OrdinalIgnoreCase)))
+                    startToolStripMenuItem_Click(null, null);
             }
             catch (Exception ex)
             {

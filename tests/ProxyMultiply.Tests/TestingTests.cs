@@ -173,7 +173,7 @@ namespace ProxyMultiply.Tests
             Settings.Default.ProxyList.Add(_socks45);
             Settings.Default.AutoDeleteDeadProxies = true;
             Environment.CurrentDirectory = _dir;
-            // The harvest's test deletes the dead proxy while the list is painted, then the window writes the list and closes.
+            // The harvest's test deletes the dead proxy from the shown list, then the window writes the list and closes.
             _main = Window.OpenShown("/getproxies", "/output=" + output, "/exit");
             _main.Until(() => _main.IsDisposed);
             string[] lines = File.ReadAllLines(output);

@@ -36,15 +36,10 @@ namespace IPProxyScraper
             {
                 SBuilder.Clear();
                 _scrape.ResetStatistic();
-                // A failing page clears SBuilder, so each url's lines are taken out after it.
-                var found = new StringBuilder();
                 foreach (var url in urls)
                 {
                     _scrape.FindProxies(url);
-                    found.Append(SBuilder);
-                    SBuilder.Clear();
                 }
-                SBuilder.Append(found);
                 BeginInvoke(new Action(ShowResults));
             }) { IsBackground = true }.Start();
         }

@@ -143,6 +143,7 @@ namespace IPProxyScraper
 
         public  void FindProxies(string url)
         {
+            var start = Form1.SBuilder.Length;
             try
             {
                 if (!GetHtml(url))
@@ -247,7 +248,7 @@ namespace IPProxyScraper
 
                 if (url.Contains("nntime.com"))
                 {
-                    rEncoded = new Regex("(\\w=\\d;){8,10}", RegexOptions.None, _timeOut );
+                    rEncoded = new Regex("(\\w=\\d;){9,10}", RegexOptions.None, _timeOut );
                     var match = rEncoded.Match(Html);
                     if (match.Length > 0 && url.Contains("nntime.com"))
                     {
@@ -419,9 +420,8 @@ namespace IPProxyScraper
             }
             catch (Exception)
             {
-                // Clears the entire shared buffer on any failure, including lines that earlier
-                // sites added to it.
-                Form1.SBuilder.Clear();
+                // Drops only the lines this url added before it failed.
+                Form1.SBuilder.Length = start;
                 NoSuccess += 1;
                 NoSuccessWebsites.Add(url);
             }
@@ -680,14 +680,14 @@ namespace IPProxyScraper
         {
             var portRaw = new List<string>();
             var ports = new List<string>();
-            var rNntime = new Regex("(\\w=\\d;){8,10}", RegexOptions.None, _timeOut);
+            var rNntime = new Regex("(\\w=\\d;){9,10}", RegexOptions.None, _timeOut);
             var mNntime = rNntime.Match(Html);
             // Split varibles ex. o=1;
             var variables = mNntime.ToString().Split(';');
 
             char portVar0, portVar1, portVar2, portVar3, portVar4, portVar5, portVar6, portVar7, portVar8, portVar9, rand1, rand3, rand5, rand7, rand9, rand11;
             string rand13, randomSwitch;
-            // The match holds 8 to 10 "x=d;" assignments, so splitting on ';' leaves a trailing
+            // The match holds 9 or 10 "x=d;" assignments, so splitting on ';' leaves a trailing
             // empty entry. With nine assignments, index 9 is that empty entry, and the second
             // branch skips the tenth variable.
             switch (variables[9] != string.Empty && variables[9] != null)

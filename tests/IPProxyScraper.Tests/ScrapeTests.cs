@@ -60,7 +60,7 @@ namespace IPProxyScraper.Tests
             using (var form = new Form1())
             {
                 form.Show();
-                // The page without proxies clears Scrape's buffer; a's lines stay all the same.
+                // The page without proxies fails alone; a's lines stay.
                 form.UrlsBox.Text = a + "\r\n" + none + "\r\n" + dead + "\r\n" + b;
                 form.ScrapeButton.PerformClick();
                 var until = DateTime.Now.AddMinutes(2);
@@ -92,8 +92,8 @@ namespace IPProxyScraper.Tests
             scrape.ResetStatistic();
             scrape.FindProxies(url);
             var failed = expected == "";
-            // A failed page clears the whole buffer, the earlier line included.
-            Assert.Equal(failed ? "" : "1.1.1.1:1\n" + expected, Form1.SBuilder.ToString());
+            // A failed page leaves the earlier line in the buffer.
+            Assert.Equal("1.1.1.1:1\n" + expected, Form1.SBuilder.ToString());
             Assert.Equal(failed ? 1 : 0, scrape.NoSuccess);
             Assert.Equal(new[] { url }, failed ? Scrape.NoSuccessWebsites : Scrape.SuccessWebsites);
             Assert.Empty(failed ? Scrape.SuccessWebsites : Scrape.NoSuccessWebsites);

@@ -42,7 +42,7 @@ namespace WinAutomation.Actions.Runtime
         {
             foreach (System.Reflection.Assembly a in AppDomain.CurrentDomain.GetAssemblies())
             {
-                if (args.Name.Substring(0, args.Name.IndexOf(",")) == a.GetName().Name)
+                if (new AssemblyName(args.Name).Name == a.GetName().Name)
                 {
                     return a;
                 }

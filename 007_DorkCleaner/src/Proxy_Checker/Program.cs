@@ -269,7 +269,7 @@ namespace Proxy_Checker
                 }
                 catch (Exception e)
                 {
-
+                    Console.WriteLine("Checking stopped: " + e.GetBaseException().Message);
                 }
             }
         }

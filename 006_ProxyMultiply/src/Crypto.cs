@@ -23,9 +23,12 @@ public static class Crypto
 
             MemoryStream msDecrypt = new MemoryStream(buffer);
             CryptoStream csDecrypt = new CryptoStream(msDecrypt, decryptor, CryptoStreamMode.Read);
-            csDecrypt.Read(fromEncrypt, 0, fromEncrypt.Length);
+            int read, total = 0;
+            while ((read = csDecrypt.Read(fromEncrypt, total, fromEncrypt.Length - total)) > 0)
+                total += read;
 
-            return Encoding.ASCII.GetString(fromEncrypt);
+            // Zero padding leaves NULs after the text.
+            return Encoding.ASCII.GetString(fromEncrypt, 0, total).TrimEnd('\0');
         }
     }
     public static string Encrypt(string key, string data)

@@ -270,6 +270,54 @@ namespace ProxyMultiply.Tests
         }
 
         [Fact]
+        public void FirefoxProxyIsMergedIntoUserJsAndClearedAgain()
+        {
+            string profile = Path.Combine(_dir, "Mozilla", "Firefox", "Profiles", "p");
+            Directory.CreateDirectory(profile);
+            string userJs = Path.Combine(profile, "user.js");
+            // LF line ends, another pref, and no proxy host or port yet.
+            File.WriteAllText(userJs, "user_pref(\"browser.startup.page\", 0);\nuser_pref(\"network.proxy.share_proxy_settings\", false);\nuser_pref(\"network.proxy.socks_remote_dns\", true);\n");
+            string config = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME");
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _dir);
+            Add("1.2.3.4:8080");
+            using (Timer ok = new Timer { Interval = 50 })
+            using (frmMain main = Open())
+            try
+            {
+                ok.Tick += (s, e) =>
+                {
+                    Form box = Application.OpenForms.Cast<Form>().LastOrDefault(f => f != main && f.AcceptButton != null);
+                    if (box != null)
+                        box.BeginInvoke(new MethodInvoker(((Button)box.AcceptButton).PerformClick));
+                };
+                ok.Start();
+                main.Show();
+                main.Call("UpdateTotalProxyCount");
+                main.Field<ListViewFlickerFree>("lvProxies").SelectedIndices.Add(0);
+                main.Call("useProxyInMozillaFirefoxToolStripMenuItem_Click", null, EventArgs.Empty);
+                main.Call("clearTheProxyInMozillaFirefoxToolStripMenuItem_Click", null, EventArgs.Empty);
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", config);
+            }
+            Assert.Equal(new[] { "user_pref(\"browser.startup.page\", 0);", "user_pref(\"network.proxy.share_proxy_settings\", false);",
+                "user_pref(\"network.proxy.socks_remote_dns\", true);", "user_pref(\"network.proxy.type\", 0);",
+                "user_pref(\"network.proxy.http_port\", 8080);", "user_pref(\"network.proxy.http\", \"1.2.3.4\");",
+                "user_pref(\"network.proxy.socks_port\", 8080);", "user_pref(\"network.proxy.socks\", \"1.2.3.4\");",
+                "user_pref(\"network.proxy.ftp_port\", 8080);", "user_pref(\"network.proxy.ftp\", \"1.2.3.4\");",
+                "user_pref(\"network.proxy.ssl_port\", 8080);", "user_pref(\"network.proxy.ssl\", \"1.2.3.4\");" }, File.ReadAllLines(userJs));
+        }
+
+        [Fact]
+        public void CryptoDecryptGivesBackWhatEncryptMade()
+        {
+            string key = new string('k', 32), text = "more than the 32 bytes of one block";
+            string sealedText = Crypto.Encrypt(key, text);
+            Assert.Equal(text, Crypto.Decrypt(key, Convert.FromBase64String(sealedText.Substring(0, 44)), sealedText.Substring(44)));
+        }
+
+        [Fact]
         public void GeoIpLooksUpAKnownAddress()
         {
             using (Open())

@@ -196,6 +196,7 @@ namespace ProxyMultiply.Tests
             Settings.Default.AutomationDelay = 1;
             Settings.Default.AutomationThreshold = 0;
             Settings.Default.AutomationFile = Path.Combine(_dir, "auto.txt");
+            Settings.Default.AutomationFileOverwrite = false;
             Settings.Default.AutomationFilePath = "/bin/sh";
             Settings.Default.AutomationFileArgs = Path.Combine(_dir, "run.sh");
             Open();
@@ -208,6 +209,27 @@ namespace ProxyMultiply.Tests
                 Assert.Equal(new[] { _socks5 }, lines);
             else
                 Assert.Equal(new[] { "\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Status\",\"Last Checked\"", "\"" + _socks5 + "\",\"" + Get(_socks5).Speed + "\",\"SOCKS5\",\"\",\"SOCKS5: OK!\",\"" + Get(_socks5).LastChecked + "\"" }, lines);
+            // A second round appends to the file: neither the headers nor the same proxy again.
+            File.Delete(args);
+            Run("tmrAutomation_Tick");
+            _main.Until(() => File.Exists(args));
+            Assert.Equal(lines, File.ReadAllLines(Path.Combine(_dir, txt ? "auto.txt" : "auto.csv")));
+        }
+
+        [Fact]
+        public void CityFileThatIsNotGzipGivesAnError()
+        {
+            WebRequest.RegisterPrefix("http://geolite.maxmind.com/", new ToStandIn { Port = _web });
+            string error = GeoCity.GetGeoIpFile();
+            File.Delete(Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "GeoIPCity.dat.gz"));
+            Assert.StartsWith("Error decompressing GeoIP file:", error);
+        }
+
+        // The city file's host is unreachable here: its request goes to the stand-in, whose judge page is no gzip.
+        private sealed class ToStandIn : IWebRequestCreate
+        {
+            public int Port;
+            public WebRequest Create(Uri uri) { return WebRequest.CreateDefault(new Uri("http://127.0.0.1:" + Port + uri.AbsolutePath)); }
         }
 
         [Theory]

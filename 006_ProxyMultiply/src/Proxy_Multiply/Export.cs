@@ -86,7 +86,7 @@ namespace Proxy_Multiply
             {
                 using (TextWriter sw = File.AppendText(FileName))
                 {
-                    if (!ExportAsTxt)
+                    if (!ExportAsTxt && new FileInfo(FileName).Length == 0)
                     {
                         // Write headers into the CSV File
                         sw.WriteLine("\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Region\",\"City\",\"Status\",\"Last Checked\"");
@@ -162,7 +162,7 @@ namespace Proxy_Multiply
             {
                 using (TextWriter sw = File.AppendText(FileName))
                 {
-                    if (!ExportAsTxt)
+                    if (!ExportAsTxt && new FileInfo(FileName).Length == 0)
                     {
                         // Write headers into the CSV File
                         sw.WriteLine("\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Region\",\"City\",\"Status\",\"Last Checked\"");
@@ -239,7 +239,7 @@ namespace Proxy_Multiply
             {
                 using (TextWriter sw = File.AppendText(FileName))
                 {
-                    if (!ExportAsTxt)
+                    if (!ExportAsTxt && new FileInfo(FileName).Length == 0)
                     {
                         // Write headers into the CSV File
                         sw.WriteLine("\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Region\",\"City\",\"Status\",\"Last Checked\"");
@@ -316,7 +316,7 @@ namespace Proxy_Multiply
             {
                 using (TextWriter sw = File.AppendText(FileName))
                 {
-                    if (!ExportAsTxt)
+                    if (!ExportAsTxt && new FileInfo(FileName).Length == 0)
                     {
                         // Write headers into the CSV File
                         sw.WriteLine("\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Region\",\"City\",\"Status\",\"Last Checked\"");
@@ -392,7 +392,7 @@ namespace Proxy_Multiply
             {
                 using (TextWriter sw = File.AppendText(FileName))
                 {
-                    if (!ExportAsTxt)
+                    if (!ExportAsTxt && new FileInfo(FileName).Length == 0)
                     {
                         // Write headers into the CSV File
                         sw.WriteLine("\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Region\",\"City\",\"Status\",\"Last Checked\"");

@@ -93,7 +93,15 @@ namespace Proxy_Multiply
 
             byte[] retVal = File.ReadAllBytes(strIP2CDBCompressed);
 
-            byte[] unzipped = Decompress(retVal);
+            byte[] unzipped;
+            try
+            {
+                unzipped = Decompress(retVal);
+            }
+            catch (Exception ex)
+            {
+                return "Error decompressing GeoIP file:\r\n\r\n" + ex.ToString();
+            }
 
             // delete current file
             try

@@ -104,7 +104,7 @@ namespace Proxy_Multiply
                     string name = accessRule.IdentityReference.Value;
                     if (accessRule.FileSystemRights != FileSystemRights.FullControl)
                     {
-                        dirsec.AddAccessRule(new FileSystemAccessRule(accessRule.IdentityReference, FileSystemRights.FullControl, AccessControlType.Allow));
+                        dirsec.AddAccessRule(new FileSystemAccessRule(accessRule.IdentityReference, FileSystemRights.Modify, AccessControlType.Allow));
                         dirinfo.SetAccessControl(dirsec);
                     }
 

@@ -73,6 +73,7 @@ namespace Proxy_Multiply
             try
             {
                 Exception ex = (Exception)e.ExceptionObject;
+                output = ex.Message + "\n\nStack Trace:\n" + ex.StackTrace;
                 string errorMsg = "An application error occurred. Please contact Valdenia Software with the following information:\n\n";
 
                 // Since we can't prevent the app from terminating, log this to the event log.
@@ -86,7 +87,6 @@ namespace Proxy_Multiply
                 // Create an EventLog instance and assign its source.
                 EventLog myLog = new EventLog();
                 myLog.Source = "ThreadException";
-                output = ex.Message + "\n\nStack Trace:\n" + ex.StackTrace;
                 myLog.WriteEntry(errorMsg + ex.Message + "\n\nStack Trace:\n" + ex.StackTrace);
             }
             catch (Exception exc)

@@ -56,9 +56,9 @@ namespace Proxy_Multiply
                             while ((sRead = r.ReadLine()) != null)
                             {
                                 // Every line becomes one entry, including the CSV header and blank
-                                // lines. A list proxy is skipped only if Contains finds it equal
-                                // to one of these parsed entries.
-                                ExistingProxies.Add(new Proxy(sRead));
+                                // lines; a CSV line gives its first column. A list proxy is skipped
+                                // when its address is one of these entries.
+                                ExistingProxies.Add(new Proxy(sRead.Split(',')[0].Trim('"')));
                             }
                         }
                     }
@@ -69,9 +69,9 @@ namespace Proxy_Multiply
                         using (TextWriter writer = w)
                         {
                             // write column headers, but only if the export type isn't TXT
-                            if (Settings.Default.OutputToTxtFile == false)
+                            if (Settings.Default.OutputToTxtFile == false && w.BaseStream.Length == 0)
                             {
-                                // This runs whenever the output is CSV, including in append mode.
+                                // Only a new or emptied file gets them; an appended one has them.
                                 writer.WriteLine("\"Proxy\",\"Speed (milliseconds)\",\"Type\",\"Country\",\"Status\",\"Last Checked\"");  
                             }
 
@@ -94,7 +94,7 @@ namespace Proxy_Multiply
                                        )
                                     {
                                         // if it's not already written to the file, write it
-                                        if (ExistingProxies.Contains(proxy) == false)
+                                        if (ExistingProxies.Any(p => p.Address == proxy.Address) == false)
                                         {
                                             // make sense for export type if it's TXT or CSV
                                             if (Settings.Default.OutputToTxtFile == true)

@@ -768,8 +768,8 @@ namespace Proxy_Multiply
                 else
                     AddStatusText("All crawler threads finished!");
                 // Returning when _AbortFetching is already set keeps a user-requested stop from
-                // starting a test run.
-                if (_AbortFetching)
+                // starting a test run; a full list set it itself and is tested all the same.
+                if (_AbortFetching && !_ListViewFull)
                     return;
                 // Setting the abort flag before testing keeps GetMoreProxies from starting another
                 // harvest.

@@ -120,11 +120,9 @@ namespace Proxy_Multiply
                                 {
                                     content = tr.ReadToEnd();
                                 }
-                                // An empty file, or one with no CRLF at all, is replaced outright
-                                // with the full set of proxy prefs. The merge path below is used
-                                // only for files that already have CRLF line breaks.
-                                if (string.IsNullOrWhiteSpace(content) ||
-                                    false == content.Contains("\r\n"))
+                                // An empty file is replaced outright with the full set of proxy
+                                // prefs. Any other file goes through the merge path below.
+                                if (string.IsNullOrWhiteSpace(content))
                                 {
                                     using (
                                         TextWriter tw = new StreamWriter(Path.Combine(profile, "user.js"),
@@ -156,6 +154,11 @@ namespace Proxy_Multiply
                                     }
                                     continue;
                                 }
+                                // Each proxy pref missing from the file gets a line of its own,
+                                // which the branches below fill in.
+                                foreach (string key in new[] { "network.proxy.type", "network.proxy.http_port", "network.proxy.http\"", "network.proxy.socks_port", "network.proxy.socks\"", "network.proxy.ftp_port", "network.proxy.ftp\"", "network.proxy.ssl_port", "network.proxy.ssl\"", "share_proxy_settings" })
+                                    if (false == content.Contains(key))
+                                        content += Environment.NewLine + key;
                                 using (TextWriter tw = new StreamWriter(Path.Combine(profile, "user.js"), false))
                                 {
                                     string allText = string.Empty;
@@ -165,84 +168,73 @@ namespace Proxy_Multiply
                                     // with Environment.NewLine.
                                     foreach (string currentLine in content.Split(new[] { "\r", "\n", "\r\n" }, StringSplitOptions.RemoveEmptyEntries))
                                     {
-                                        // && binds tighter than ||, so each branch is taken either
-                                        // when this line holds the key or when the key appears
-                                        // nowhere in the file. The branches are tried in order,
-                                        // and only the first one taken rewrites the line.
+                                        // Each branch rewrites the line that holds its key. The
+                                        // branches are tried in order, and only the first one taken
+                                        // rewrites the line.
                                         if (false == string.IsNullOrEmpty(currentLine) &&
-                                            currentLine.Contains("network.proxy.type") ||
-                                            false == content.Contains("network.proxy.type"))
+                                            currentLine.Contains("network.proxy.type"))
                                         {
                                             allText += "user_pref(\"network.proxy.type\", 1);" +
                                                        Environment.NewLine;
                                         }
 
-                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.http_port") ||
-                                                 false == content.Contains("network.proxy.http_port"))
+                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.http_port"))
                                         {
                                             allText += "user_pref(\"network.proxy.http_port\", " +
                                                        proxyStr.Split(':')[1] + ");" +
                                                        Environment.NewLine;
                                         }
 
-                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.http") ||
-                                                 false == content.Contains("network.proxy.http"))
+                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.http\""))
                                         {
                                             allText += "user_pref(\"network.proxy.http\", \"" +
                                                        proxyStr.Split(':')[0] + "\");" +
                                                        Environment.NewLine;
                                         }
 
-                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.socks_port") ||
-                                                 false == content.Contains("network.proxy.socks_port"))
+                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.socks_port"))
                                         {
                                             allText += "user_pref(\"network.proxy.socks_port\", " +
                                                        proxyStr.Split(':')[1] + ");" +
                                                        Environment.NewLine;
                                         }
 
-                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.socks") ||
-                                                 false == content.Contains("network.proxy.socks"))
+                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.socks\""))
                                         {
                                             allText += "user_pref(\"network.proxy.socks\", \"" +
                                                        proxyStr.Split(':')[0] + "\");" +
                                                        Environment.NewLine;
                                         }
 
-                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.ftp_port") ||
-                                                 false == content.Contains("network.proxy.ftp_port"))
+                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.ftp_port"))
                                         {
                                             allText += "user_pref(\"network.proxy.ftp_port\", " +
                                                        proxyStr.Split(':')[1] + ");" +
                                                        Environment.NewLine;
                                         }
 
-                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.ftp") ||
-                                                 false == content.Contains("network.proxy.ftp"))
+                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.ftp\""))
                                         {
                                             allText += "user_pref(\"network.proxy.ftp\", \"" +
                                                        proxyStr.Split(':')[0] + "\");" +
                                                        Environment.NewLine;
                                         }
 
-                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.ssl_port") ||
-                                                 false == content.Contains("network.proxy.ssl_port"))
+                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.ssl_port"))
                                         {
                                             allText += "user_pref(\"network.proxy.ssl_port\", " +
                                                        proxyStr.Split(':')[1] + ");" +
                                                        Environment.NewLine;
                                         }
 
-                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.ssl") ||
-                                                 false == content.Contains("network.proxy.ssl"))
+                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("network.proxy.ssl\""))
                                         {
                                             allText += "user_pref(\"network.proxy.ssl\", \"" +
                                                        proxyStr.Split(':')[0] + "\");" +
                                                        Environment.NewLine;
                                         }
 
-                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("share_proxy_settings") ||
-                                                 false == content.Contains("share_proxy_settings"))
+                                        else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("share_proxy_settings"))
                                         {
                                             allText += "user_pref(\"network.proxy.share_proxy_settings\", true);" +
                                                        Environment.NewLine;
@@ -361,7 +353,8 @@ namespace Proxy_Multiply
 
                                     else if (false == string.IsNullOrEmpty(currentLine) && currentLine.Contains("share_proxy_settings"))
                                     {
-                                        allText += "user_pref(\"network.proxy.share_proxy_settings\", false);";
+                                        allText += "user_pref(\"network.proxy.share_proxy_settings\", false);" +
+                                                   Environment.NewLine;
                                     }
 
                                     else

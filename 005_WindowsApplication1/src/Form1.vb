@@ -23,6 +23,7 @@ Public Class Form1
     Dim anonymouslist As New List(Of String) 'Dim Anonymous List
     Dim elitelist As New List(Of String) ' Dim Elite List
     Private isstopped As Boolean
+    Dim runid As Integer ' Counts runs, so threads of a stopped run stay stopped
 #End Region
 
 #Region "Start"
@@ -54,11 +55,13 @@ Public Class Form1
         anonymouscount = 0 'Reset anonymouscount
         elitecount = 0 'Reset elitecount
         isstopped = False
+        runid += 1 ' A new run: threads still left from an earlier one record nothing more
+        Dim run = runid
         updateTimer.Enabled = True 'Enable updating GUI
 
         ' Start threads
         For loopcreate = 0 To threads - 1 ' Loop for Thread ID (Creating the threads in a real loop)
-            Dim checkThread As New Thread(AddressOf checkSub) ' Create thread
+            Dim checkThread As New Thread(Sub(num) checkSub(num, run)) ' Create thread for this run
             checkThread.Start(loopcreate)  ' Start thread with its offset
             threadlist.Add(checkThread) ' Add to threadlist
         Next
@@ -66,7 +69,7 @@ Public Class Form1
 #End Region
 
 #Region "Check"
-    Private Sub checkSub(ByVal num As Integer)
+    Private Sub checkSub(ByVal num As Integer, ByVal run As Integer)
         For loopStartOffset As Integer = num To loadedcount - 1 Step threads ' Start Loop
             Dim ip As String ' Dim ip
             If loopStartOffset < loadedcount Then ' If we still have proxies to check in the file
@@ -82,12 +85,14 @@ Public Class Form1
                     ' A timeout or refused connection throws here, so a proxy only reaches the
                     ' working list if the page answers through it.
                     Dim Response As HttpWebResponse = PHP.GetResponse() ' Get response
-                    ' Once Stop is pressed, a request that returns late is not recorded.
-                    If isstopped Then
+                    ' Once Stop is pressed or a new run started, a request that returns late is not recorded.
+                    If isstopped OrElse run <> runid Then
                         Exit For
                     Else
-                        workingcount += 1 ' Add to working count
-                        workinglist.Add(ip) ' Add to working List
+                        SyncLock workinglist
+                            workingcount += 1 ' Add to working count
+                            workinglist.Add(ip) ' Add to working List
+                        End SyncLock
                     End If
 
                     Dim readStream As New IO.StreamReader(Response.GetResponseStream()) ' Read Source
@@ -96,18 +101,22 @@ Public Class Form1
                     ' Elite is checked only inside this branch, so every elite proxy is also
                     ' anonymous.
                     If Not source.Contains("Your IP is detected") Then ' Anonymous Proxy Rule
-                        If isstopped Then
+                        If isstopped OrElse run <> runid Then
                             Exit For
                         Else
-                            anonymouscount += 1 ' Add to Anonymous Count
-                            anonymouslist.Add(ip) ' Add to Anonymous List
+                            SyncLock anonymouslist
+                                anonymouscount += 1 ' Add to Anonymous Count
+                                anonymouslist.Add(ip) ' Add to Anonymous List
+                            End SyncLock
                         End If
                         If source.Contains(">high-anonymous (elite) proxy</") Then ' Elite Proxy Rule
-                            If isstopped Then
+                            If isstopped OrElse run <> runid Then
                                 Exit For
                             Else
-                                elitecount += 1 ' Add to Elite Count
-                                elitelist.Add(ip) ' Add to Elite List
+                                SyncLock elitelist
+                                    elitecount += 1 ' Add to Elite Count
+                                    elitelist.Add(ip) ' Add to Elite List
+                                End SyncLock
                             End If
                         End If
                     End If
@@ -115,11 +124,11 @@ Public Class Form1
                 End Try
                 ' Failed proxies are counted too, so remainingcount reaches 0 once every line has
                 ' been tried, whatever the result.
-                If isstopped Then
+                If isstopped OrElse run <> runid Then
                     Exit For
                 Else
-                    triedcount += 1 ' Add to tried count
-                    remainingcount -= 1 ' Deduct from remaining count
+                    Interlocked.Increment(triedcount) ' Add to tried count
+                    Interlocked.Decrement(remainingcount) ' Deduct from remaining count
                 End If
             End If
         Next
@@ -129,7 +138,7 @@ Public Class Form1
 #Region "Complete / Stop"
     Private Sub complete()
         ' Threads are not aborted; each exits once its current request returns and it sees this
-        ' flag.
+        ' flag, or a newer run.
         isstopped = True
         threadlist.Clear()
         stopbtn.Enabled = False 'Disable Stop Button

@@ -84,42 +84,43 @@ Public Class Form1
 
                     ' A timeout or refused connection throws here, so a proxy only reaches the
                     ' working list if the page answers through it.
-                    Dim Response As HttpWebResponse = PHP.GetResponse() ' Get response
-                    ' Once Stop is pressed or a new run started, a request that returns late is not recorded.
-                    If isstopped OrElse run <> runid Then
-                        Exit For
-                    Else
-                        SyncLock workinglist
-                            workingcount += 1 ' Add to working count
-                            workinglist.Add(ip) ' Add to working List
-                        End SyncLock
-                    End If
-
-                    Dim readStream As New IO.StreamReader(Response.GetResponseStream()) ' Read Source
-                    Dim source As String = readStream.ReadToEnd() ' Add Source var
-                    ' A proxy counts as anonymous when the page does not report the caller's IP.
-                    ' Elite is checked only inside this branch, so every elite proxy is also
-                    ' anonymous.
-                    If Not source.Contains("Your IP is detected") Then ' Anonymous Proxy Rule
+                    Using Response As HttpWebResponse = PHP.GetResponse() ' Get response (closed, with its stream, at End Using)
+                        ' Once Stop is pressed or a new run started, a request that returns late is not recorded.
                         If isstopped OrElse run <> runid Then
                             Exit For
                         Else
-                            SyncLock anonymouslist
-                                anonymouscount += 1 ' Add to Anonymous Count
-                                anonymouslist.Add(ip) ' Add to Anonymous List
+                            SyncLock workinglist
+                                workingcount += 1 ' Add to working count
+                                workinglist.Add(ip) ' Add to working List
                             End SyncLock
                         End If
-                        If source.Contains(">high-anonymous (elite) proxy</") Then ' Elite Proxy Rule
+
+                        Dim readStream As New IO.StreamReader(Response.GetResponseStream()) ' Read Source
+                        Dim source As String = readStream.ReadToEnd() ' Add Source var
+                        ' A proxy counts as anonymous when the page does not report the caller's IP.
+                        ' Elite is checked only inside this branch, so every elite proxy is also
+                        ' anonymous.
+                        If Not source.Contains("Your IP is detected") Then ' Anonymous Proxy Rule
                             If isstopped OrElse run <> runid Then
                                 Exit For
                             Else
-                                SyncLock elitelist
-                                    elitecount += 1 ' Add to Elite Count
-                                    elitelist.Add(ip) ' Add to Elite List
+                                SyncLock anonymouslist
+                                    anonymouscount += 1 ' Add to Anonymous Count
+                                    anonymouslist.Add(ip) ' Add to Anonymous List
                                 End SyncLock
                             End If
+                            If source.Contains(">high-anonymous (elite) proxy</") Then ' Elite Proxy Rule
+                                If isstopped OrElse run <> runid Then
+                                    Exit For
+                                Else
+                                    SyncLock elitelist
+                                        elitecount += 1 ' Add to Elite Count
+                                        elitelist.Add(ip) ' Add to Elite List
+                                    End SyncLock
+                                End If
+                            End If
                         End If
-                    End If
+                    End Using
                 Catch
                 End Try
                 ' Failed proxies are counted too, so remainingcount reaches 0 once every line has

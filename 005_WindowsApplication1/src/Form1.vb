@@ -222,9 +222,11 @@ Public Class Form1
         If SFD.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' An existing file is overwritten, not appended to.
             Dim file As New StreamWriter(SFD.FileName)
-            For Each item In workinglist
-                file.WriteLine(item)
-            Next
+            SyncLock workinglist
+                For Each item In workinglist
+                    file.WriteLine(item)
+                Next
+            End SyncLock
             file.Close()
         End If
     End Sub
@@ -234,9 +236,11 @@ Public Class Form1
     Private Sub saveanonymousBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles saveanonymousBtn.Click
         If SFD.ShowDialog = Windows.Forms.DialogResult.OK Then
             Dim file As New StreamWriter(SFD.FileName)
-            For Each item In anonymouslist
-                file.WriteLine(item)
-            Next
+            SyncLock anonymouslist
+                For Each item In anonymouslist
+                    file.WriteLine(item)
+                Next
+            End SyncLock
             file.Close()
         End If
     End Sub
@@ -246,9 +250,11 @@ Public Class Form1
     Private Sub saveeliteBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles saveeliteBtn.Click
         If SFD.ShowDialog = Windows.Forms.DialogResult.OK Then
             Dim file As New StreamWriter(SFD.FileName)
-            For Each item In elitelist
-                file.WriteLine(item)
-            Next
+            SyncLock elitelist
+                For Each item In elitelist
+                    file.WriteLine(item)
+                Next
+            End SyncLock
             file.Close()
         End If
     End Sub

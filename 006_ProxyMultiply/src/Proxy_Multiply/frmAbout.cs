@@ -161,8 +161,8 @@ namespace Proxy_Multiply
             txtChanges.AppendText("1.0.0.71" + Environment.NewLine);
             txtChanges.AppendText("-------" + Environment.NewLine);
             txtChanges.AppendText("- Anchor links with the non-standard ' character in the HREF parameter (as opposed to \") will now be properly crawled." + Environment.NewLine);
-            txtChanges.AppendText("- Added an indicator for number of SOCKS proxies to the proxy list count display (bottom left corner of main window).");
-            txtChanges.AppendText("- The main window can no longer be resized to small than 956 width, which will allow all of the menu bar items to be displayed without being hidden.");
+            txtChanges.AppendText("- Added an indicator for number of SOCKS proxies to the proxy list count display (bottom left corner of main window)." + Environment.NewLine);
+            txtChanges.AppendText("- The main window can no longer be resized to small than 956 width, which will allow all of the menu bar items to be displayed without being hidden." + Environment.NewLine);
             txtChanges.AppendText(Environment.NewLine);
 
             txtChanges.AppendText("1.0.0.70" + Environment.NewLine);

@@ -129,13 +129,12 @@ namespace Proxy_Multiply
                     if (_AbortFetching || _InternalAbortScraping)
                         break;
                     
-                    if (Properties.Settings.Default.CrawlRecursive && !string.IsNullOrEmpty(response))
+                    // Because && binds tighter than ||, any XML response skips link following,
+                    // not only Bing responses. The proxy scan of this page and the progress-bar
+                    // update below still run.
+                    if (Properties.Settings.Default.CrawlRecursive && !string.IsNullOrEmpty(response) &&
+                        !(Url.Contains("bing.com") && response.Contains("No results found") || response.StartsWith("<?xml")))
                     {
-                        // Because && binds tighter than ||, any XML response skips link following,
-                        // not only Bing responses. Skipping with continue also skips the proxy
-                        // scan of this page and the progress-bar update.
-                        if (Url.Contains("bing.com") && response.Contains("No results found") || response.StartsWith("<?xml"))
-                            continue;
                         List<string> links = LinkFinder.FindLinksFromWebpage(response, false);
                         try
                         {
@@ -151,12 +150,19 @@ namespace Proxy_Multiply
                                 if (!newLink.StartsWith("http") && !newLink.StartsWith("www"))
                                 {
                                     Uri uri = new Uri(Url);
-                                    Uri absoluteURI = new Uri(uri, newLink);
+                                    Uri absoluteURI;
+                                    // A malformed link is skipped, not the rest of the page's links.
+                                    if (!Uri.TryCreate(uri, newLink, out absoluteURI))
+                                        continue;
                                     temp = absoluteURI.ToString();
                                 }
                                 // Links taken from HTML keep their entity-encoded ampersands,
                                 // which must be decoded before the request is made.
                                 temp = temp.Replace("&amp;", "&");
+                                // A link the request cannot be built from is skipped the same way.
+                                Uri linkUri;
+                                if (!Uri.TryCreate(temp, UriKind.Absolute, out linkUri))
+                                    continue;
                                 bool isNewUrl = false;
                                 // URLsAlreadyCrawled is shared across threads. Add returns false
                                 // for a URL already seen, so each link is fetched only once
@@ -862,14 +868,11 @@ namespace Proxy_Multiply
                 request.Proxy = null;
                 
                 // read response
-                var r = request.GetResponse();
-                var s = r.GetResponseStream();
-                var sr = new StreamReader(s, Encoding.UTF8);
-                var response = sr.ReadToEnd();
-
-                // close up
-                r.Close();
-                s.Close();
+                string response;
+                using (var r = request.GetResponse())
+                using (var s = r.GetResponseStream())
+                using (var sr = new StreamReader(s, Encoding.UTF8))
+                    response = sr.ReadToEnd();
 
                 // AOL result pages use a different link format, so the link finder is called with
                 // its flag set to true.

@@ -390,11 +390,17 @@ namespace Proxy_Multiply
                     Properties.Settings.Default.Save();
                     MessageBox.Show("There was an error loading your Geo IP city file. Please open the Configuration window and re-check the box to enable city/region checking of proxies.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
 
-                    //Load the regular Geo IP files.
+                    //Load the regular Geo IP files, closing the city file first.
+                    try
+                    {
+                        CountryLookup.close();
+                    }
+                    catch (Exception) { }
                     CountryLookup = new LookupService(Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "GeoIP.dat"), LookupService.GEOIP_MEMORY_CACHE);
                 }
 
-                _UseCityGeoLocation = true;
+                // False once the test read failed and the country file was loaded instead.
+                _UseCityGeoLocation = Properties.Settings.Default.CheckCityAndRegion;
             }
             else
             {
@@ -429,6 +435,7 @@ namespace Proxy_Multiply
                 if (!string.IsNullOrEmpty(Properties.Settings.Default.AutomationFileStartIn))
                     process.StartInfo.WorkingDirectory = Properties.Settings.Default.AutomationFileStartIn; 
                 process.Start();
+                process.Dispose();
                 output = "success";
             }
             catch (Exception exception)
@@ -639,10 +646,10 @@ namespace Proxy_Multiply
         {
             if (Properties.Settings.Default.OutputToTxtFile)
                 Properties.Settings.Default.AutomationFile =
-                    Properties.Settings.Default.AutomationFile.Replace("csv", "txt");
+                    System.Text.RegularExpressions.Regex.Replace(Properties.Settings.Default.AutomationFile, @"\.csv$", ".txt");
             else
                 Properties.Settings.Default.AutomationFile =
-                    Properties.Settings.Default.AutomationFile.Replace("txt", "csv");
+                    System.Text.RegularExpressions.Regex.Replace(Properties.Settings.Default.AutomationFile, @"\.txt$", ".csv");
             Properties.Settings.Default.Save();
 
             BackgroundWorker bgPostAutomationProcess = new BackgroundWorker();

@@ -43,11 +43,10 @@ namespace Proxy_Multiply
 
             //Populate the ModuleList:
             //Modules will be located in the directory of this assembly
-            AggregateCatalog tmp_catalog = new AggregateCatalog();
             // Only "*.dll" files in the executable's own folder are scanned, so a module placed
             // anywhere else is never found.
-            tmp_catalog.Catalogs.Add(new DirectoryCatalog(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location),"*.dll"));
-            _container = new CompositionContainer(tmp_catalog);
+            catalog.Catalogs.Add(new DirectoryCatalog(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location),"*.dll"));
+            _container = new CompositionContainer(catalog);
 
             //The container will examine all objects and parse for expected attributes
             //Instantiation and importing of objects are handled in this method
@@ -261,6 +260,7 @@ namespace Proxy_Multiply
 
         public void Dispose()
         {
+            this._container.Dispose();
             this.catalog.Dispose();
             this.catalog = null;
             ModuleList.Clear();

@@ -317,9 +317,10 @@ namespace Proxy_Multiply
                     byte[] b = File.ReadAllBytes(sProxiesPath);
 
                     // The file is read fully into memory and sent in a single write.
-                    Stream requestStream = request.GetRequestStream();
-                    requestStream.Write(b, 0, b.Length);
-                    requestStream.Close();
+                    using (Stream requestStream = request.GetRequestStream())
+                        requestStream.Write(b, 0, b.Length);
+                    // The server's answer is fetched, so a failed upload throws and is logged.
+                    request.GetResponse().Close();
 
                     AddStatusText("Proxy list uploaded to FTP successfully!");
                 }

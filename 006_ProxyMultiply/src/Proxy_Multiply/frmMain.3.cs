@@ -635,15 +635,18 @@ namespace Proxy_Multiply
                             if (proxyType.Equals("N/A", StringComparison.OrdinalIgnoreCase))
                                 continue;
                             _mHandler.AddGoodProxyResult(proxy);
+                            // The testing threads share FetchURLs, so each check and add is one step.
                             if (!String.IsNullOrWhiteSpace(proxy.LeechUrl))
                             {
-                                if (!Settings.Default.FetchURLs.Contains(proxy.LeechUrl))
-                                    Settings.Default.FetchURLs.Add(proxy.LeechUrl);
+                                lock (Settings.Default.FetchURLs)
+                                    if (!Settings.Default.FetchURLs.Contains(proxy.LeechUrl))
+                                        Settings.Default.FetchURLs.Add(proxy.LeechUrl);
                             }
                             if (!String.IsNullOrWhiteSpace(proxy.LeechUrl_Parent))
                             {
-                                if (!Settings.Default.FetchURLs.Contains(proxy.LeechUrl_Parent))
-                                    Settings.Default.FetchURLs.Add(proxy.LeechUrl_Parent);
+                                lock (Settings.Default.FetchURLs)
+                                    if (!Settings.Default.FetchURLs.Contains(proxy.LeechUrl_Parent))
+                                        Settings.Default.FetchURLs.Add(proxy.LeechUrl_Parent);
                             }
                         }
                     }

@@ -376,17 +376,16 @@ namespace Proxy_Multiply
                                 tw.WriteLine("user_pref(\"network.proxy.share_proxy_settings\", false);");
                             }
                         }
-                        // This sits inside the profile loop, so the success box and the state
-                        // reset happen once per profile folder.
-                        MessageBox.Show(
-                                        "Change successful. You must restart Mozilla for the changes to take effect.",
-                                        "Success",
-                                        MessageBoxButtons.OK,
-                                        MessageBoxIcon.Asterisk);
-                        _SetActiveProxyMozilla = false;
-                        _ActiveProxy = string.Empty;
-                        lblActiveProxy.Text = "No proxy is being used in your Web Browser.";
                     }
+                    // Shown once, after all profiles are written.
+                    MessageBox.Show(
+                                    "Change successful. You must restart Mozilla for the changes to take effect.",
+                                    "Success",
+                                    MessageBoxButtons.OK,
+                                    MessageBoxIcon.Asterisk);
+                    _SetActiveProxyMozilla = false;
+                    _ActiveProxy = string.Empty;
+                    lblActiveProxy.Text = "No proxy is being used in your Web Browser.";
                 }
                 catch (Exception exception)
                 {

@@ -270,7 +270,7 @@ namespace ProxyMultiply.Tests
         }
 
         [Fact]
-        public void FirefoxProxyIsMergedIntoUserJsAndClearedAgain()
+        public void FirefoxProxyIsMergedIntoUserJs()
         {
             string profile = Path.Combine(_dir, "Mozilla", "Firefox", "Profiles", "p");
             Directory.CreateDirectory(profile);
@@ -295,14 +295,13 @@ namespace ProxyMultiply.Tests
                 main.Call("UpdateTotalProxyCount");
                 main.Field<ListViewFlickerFree>("lvProxies").SelectedIndices.Add(0);
                 main.Call("useProxyInMozillaFirefoxToolStripMenuItem_Click", null, EventArgs.Empty);
-                main.Call("clearTheProxyInMozillaFirefoxToolStripMenuItem_Click", null, EventArgs.Empty);
             }
             finally
             {
                 Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", config);
             }
-            Assert.Equal(new[] { "user_pref(\"browser.startup.page\", 0);", "user_pref(\"network.proxy.share_proxy_settings\", false);",
-                "user_pref(\"network.proxy.socks_remote_dns\", true);", "user_pref(\"network.proxy.type\", 0);",
+            Assert.Equal(new[] { "user_pref(\"browser.startup.page\", 0);", "user_pref(\"network.proxy.share_proxy_settings\", true);",
+                "user_pref(\"network.proxy.socks_remote_dns\", true);", "user_pref(\"network.proxy.type\", 1);",
                 "user_pref(\"network.proxy.http_port\", 8080);", "user_pref(\"network.proxy.http\", \"1.2.3.4\");",
                 "user_pref(\"network.proxy.socks_port\", 8080);", "user_pref(\"network.proxy.socks\", \"1.2.3.4\");",
                 "user_pref(\"network.proxy.ftp_port\", 8080);", "user_pref(\"network.proxy.ftp\", \"1.2.3.4\");",

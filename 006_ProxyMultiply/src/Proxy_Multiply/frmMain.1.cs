@@ -101,7 +101,7 @@ namespace Proxy_Multiply
             {
                 foreach (string line in File.ReadAllLines(fileName))
                 {
-                    string proxy = line.Split(',')[0].Trim().Trim('"');
+                    string proxy = ProxyOfLine(line);
                     if (IsValidProxy(proxy) && ListProxies.TryAddProxy(proxy))
                         count++;
                 }
@@ -113,6 +113,14 @@ namespace Proxy_Multiply
             }
             UpdateTotalProxyCount();
             return count;
+        }
+
+        /// <summary>
+        /// The address a list line holds: the line itself, or a CSV line's first column.
+        /// </summary>
+        private static string ProxyOfLine(string line)
+        {
+            return line.Split(',')[0].Trim().Trim('"');
         }
 
         /// <summary>

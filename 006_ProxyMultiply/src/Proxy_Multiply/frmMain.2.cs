@@ -58,7 +58,7 @@ namespace Proxy_Multiply
                                 // Every line becomes one entry, including the CSV header and blank
                                 // lines; a CSV line gives its first column. A list proxy is skipped
                                 // when its address is one of these entries.
-                                ExistingProxies.Add(new Proxy(sRead.Split(',')[0].Trim('"')));
+                                ExistingProxies.Add(new Proxy(ProxyOfLine(sRead)));
                             }
                         }
                     }

@@ -238,7 +238,7 @@ namespace Proxy_Multiply
                                 foreach (string line in proxies)
                                 {
                                     // A CSV line's first column holds the address, as Import takes it.
-                                    string proxy = line.Split(',')[0].Trim().Trim('"');
+                                    string proxy = ProxyOfLine(line);
                                     if (IsValidProxy(proxy) && ListProxies.TryAddProxy(proxy)) tempCounter++;
                                 }
                                 AddStatusText("Loaded " + tempCounter + " proxies from your command line specified input file.");

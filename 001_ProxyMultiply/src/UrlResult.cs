@@ -13,26 +13,14 @@ namespace Proxy_Multiply
 
         public ushort GetGoodPercentage()
         {
-            uint total;
-            try
-            {
-                total = Good + Bad;
-            }
-            catch
-            {
-                total = 0;
-            }
+            var total = Good + Bad;
 
             // Nothing counted yet reports zero rather than dividing by zero.
             if (total == 0) return 0;
 
             // Good becomes a double before dividing, so 1 good and 2 bad gives 33.33, rounded to
             // 33.
-            var percentage = System.Math.Round((double) Good/total*100);
-
-            var ret = (ushort) percentage;
-
-            return ret;
+            return (ushort) System.Math.Round((double) Good/total*100);
         }
     }
 }

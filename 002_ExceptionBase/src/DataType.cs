@@ -1,7 +1,3 @@
-using System;
-using System.Windows.Forms;
-using System.Security.Cryptography;
-
 namespace ExceptionBase
 {
     /// <summary>資料格式（Data Type）
@@ -29,5 +25,5 @@ namespace ExceptionBase
 
         /// <summary>Binary</summary>
         Binary,
-    };
+    }
 }

@@ -8,8 +8,6 @@ using System;
 using System.IO;
 using System.Windows.Forms;
 
-using WinAutomation.Shared.Runtime;
-
 using System.Reflection;
 
 namespace WinAutomation.Actions.Runtime
@@ -40,7 +38,7 @@ namespace WinAutomation.Actions.Runtime
 
         static Assembly CurrentDomain_AssemblyResolve(object sender, ResolveEventArgs args)
         {
-            foreach (System.Reflection.Assembly a in AppDomain.CurrentDomain.GetAssemblies())
+            foreach (Assembly a in AppDomain.CurrentDomain.GetAssemblies())
             {
                 if (new AssemblyName(args.Name).Name == a.GetName().Name)
                 {
@@ -69,10 +67,10 @@ namespace WinAutomation.Actions.Runtime
             // Maps "Foo, Version=..." to the resource name "Foo.dll" and loads that resource when
             // it is requested.
             string resource_name = string.Format("{0}.dll", args.Name.Substring(0, args.Name.IndexOf(',')));
-            var s = Assembly.GetExecutingAssembly().GetManifestResourceStream(resource_name);
-            s.Position = 0L;
-            byte[] bytes = new byte[s.Length];
-            s.Read(bytes, 0, bytes.Length);    
+            var resource = Assembly.GetExecutingAssembly().GetManifestResourceStream(resource_name);
+            resource.Position = 0L;
+            byte[] bytes = new byte[resource.Length];
+            resource.Read(bytes, 0, bytes.Length);    
             return Assembly.Load(bytes);
         }
     }

@@ -18,10 +18,10 @@ namespace Proxy_Checker
     {
         static List<string> proxyList = new List<string>();
         /// <summary>
-        /// Both choice fields are read inside the parallel loop. They must be set by UserInput
-        /// before GrabProxy runs.
+        /// GrabProxy reads sourceChoice, and its parallel loop reads typeChoice. Both must be set by
+        /// UserInput before GrabProxy runs.
         /// </summary>
-        static int tested = 0, working = 0, dead = 0, threads = 0, timeout = 0, choice = 0, choice1 = 0;
+        static int tested = 0, working = 0, dead = 0, threads = 0, timeout = 0, sourceChoice = 0, typeChoice = 0;
         private static readonly string WorkingPath = "Working.txt";
         private static readonly Writer writer = new Writer();
         static string data;
@@ -40,7 +40,7 @@ namespace Proxy_Checker
         {
             // The file is kept as raw text. It is not parsed as JSON; ScrapeUrl, CheckUrl and
             // JudgeUrl pull values out of it with regular expressions.
-            data = File.ReadAllText("Config.json").ToString();
+            data = File.ReadAllText("Config.json");
         }
 
         static void UserInput()
@@ -65,8 +65,8 @@ namespace Proxy_Checker
             // here, before any download.
             threads = Convert.ToInt32(thread);
             timeout = Convert.ToInt32(time);
-            choice = Convert.ToInt32(choices);
-            choice1 = Convert.ToInt32(type);
+            sourceChoice = Convert.ToInt32(choices);
+            typeChoice = Convert.ToInt32(type);
 
         }
 
@@ -92,7 +92,7 @@ namespace Proxy_Checker
                     writer.AppendToFile(proxy);
                     Interlocked.Increment(ref working);
                 }
-                catch (Exception e)
+                catch (Exception)
                 {
                     Console.ForegroundColor = ConsoleColor.Red;
                     Console.WriteLine("dead - " + proxy);
@@ -117,7 +117,7 @@ namespace Proxy_Checker
                     writer.AppendToFile(proxy);
                     Interlocked.Increment(ref working);
                 }
-                catch (Exception e)
+                catch (Exception)
                 {
                     Console.ForegroundColor = ConsoleColor.Red;
                     Console.WriteLine("dead - " + proxy);
@@ -171,7 +171,7 @@ namespace Proxy_Checker
                     writer.AppendToFile(proxy);
                     return true;
                 }
-                catch (Exception e)
+                catch (Exception)
                 {
                     Console.ForegroundColor = ConsoleColor.Red;
                     Console.WriteLine("dead - " + proxy);
@@ -191,7 +191,7 @@ namespace Proxy_Checker
                 File.Delete("HTTPProxies.txt");
                 File.Delete("HTTP_Working_Proxies.txt");
             }
-            catch (Exception e)
+            catch (Exception)
             {
 
             }
@@ -199,7 +199,7 @@ namespace Proxy_Checker
             using (WebClient client = new WebClient())
             {
                 
-                if (choice == 1)
+                if (sourceChoice == 1)
                 {
                    // Option 1 downloads from the CheckUrl entry; option 2 uses ScrapeUrl. Each
                    // downloaded file is read one proxy per line.
@@ -209,7 +209,7 @@ namespace Proxy_Checker
                         proxyList.Add(line);
                     }
                 }
-                else if (choice == 2)
+                else if (sourceChoice == 2)
                 {
                     client.DownloadFile(ScrapeUrl(data), "HTTPProxies.txt");
                     foreach (string line in File.ReadLines("HTTPProxies.txt"))
@@ -220,12 +220,10 @@ namespace Proxy_Checker
                 else
                 {
                     Console.WriteLine("Proxy.txt : ");
-                    // This local string hides the integer field only inside this block. The
-                    // parallel loop below still reads the field set by UserInput.
-                    string choice1 = Console.ReadLine().ToString();
-                    string[] Lines = File.ReadAllLines(choice1);
+                    string fileName = Console.ReadLine().ToString();
+                    string[] lines = File.ReadAllLines(fileName);
 
-                    foreach (string line in Lines)
+                    foreach (string line in lines)
                     {
                         proxyList.Add(line);
                     }
@@ -245,7 +243,7 @@ namespace Proxy_Checker
                     {
                         // A type other than 1, 2 or 3 tests nothing and leaves every counter
                         // unchanged.
-                        if (choice1 == 1)
+                        if (typeChoice == 1)
                         {
                             CheckProxyHTTP(proxy);
                             // `tested` is incremented before the title is built, so it counts
@@ -253,13 +251,13 @@ namespace Proxy_Checker
                             Interlocked.Increment(ref tested);
                             Console.Title = "ProxyChecker | By JaneDoe | Tested: " + tested + "/" + proxyList.Count + " Working: " + working + " Dead: " + dead;
                         }
-                        else if (choice1 == 2)
+                        else if (typeChoice == 2)
                         {
                             CheckProxySocks4(proxy);
                             Interlocked.Increment(ref tested);
                             Console.Title = "ProxyChecker | By JaneDoe | Tested: " + tested + "/" + proxyList.Count + " Working: " + working + " Dead: " + dead;
                         }
-                        else if (choice1 == 3)
+                        else if (typeChoice == 3)
                         {
                             CheckProxySocks5(proxy);
                             Interlocked.Increment(ref tested);

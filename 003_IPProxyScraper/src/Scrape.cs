@@ -5,7 +5,6 @@ using System.Linq;
 using System.Net;
 using System.Text;
 using System.Text.RegularExpressions;
-using System.Windows.Forms;
 using System.Web;
 
 namespace IPProxyScraper
@@ -105,8 +104,7 @@ namespace IPProxyScraper
                             streamReader = new StreamReader(stream, Encoding.GetEncoding(response.CharacterSet));
                         }
 
-                        var responseString = streamReader.ReadToEnd();
-                        Html = responseString;
+                        Html = streamReader.ReadToEnd();
 
                         response.Close(); // close
                         streamReader.Close(); // close
@@ -132,8 +130,7 @@ namespace IPProxyScraper
             var base64Bytes = Convert.FromBase64String(encodedData);
             // Encoding.Default is the system ANSI code page, so bytes above 127 decode differently
             // from machine to machine.
-            var deBase64 = Encoding.Default.GetString(base64Bytes);
-            return deBase64;
+            return Encoding.Default.GetString(base64Bytes);
         }
 
         string HtmlDecoder( string encodedData )
@@ -535,26 +532,22 @@ namespace IPProxyScraper
                 {
                     case 1:
                     {
-                        var full = ip1 + "." + ip2 + "." + ip3 + "." + ip4 + ":" + port;
-                        Proxy.Dump(full);
+                        Proxy.Dump(ip1 + "." + ip2 + "." + ip3 + "." + ip4 + ":" + port);
                         break;
                     }
                     case 2:
                     {
-                        var full = ip4 + "." + ip1 + "." + ip2 + "." + ip3 + ":" + port;
-                        Proxy.Dump(full);
+                        Proxy.Dump(ip4 + "." + ip1 + "." + ip2 + "." + ip3 + ":" + port);
                         break;
                     }
                     case 3:
                     {
-                        var full = ip3 + "." + ip4 + "." + ip1 + "." + ip2 + ":" + port;
-                        Proxy.Dump(full);
+                        Proxy.Dump(ip3 + "." + ip4 + "." + ip1 + "." + ip2 + ":" + port);
                         break;
                     }
                     case 4:
                     {
-                        var full = ip2 + "." + ip3 + "." + ip4 + "." + ip1 + ":" + port;
-                        Proxy.Dump(full);
+                        Proxy.Dump(ip2 + "." + ip3 + "." + ip4 + "." + ip1 + ":" + port);
                         break;
                     }
                 }
@@ -566,7 +559,7 @@ namespace IPProxyScraper
             var rProxiesIps = new Regex("(\\d{1,3}\\.){3}\\d{1,3}", RegexOptions.None, _timeOut);
             var proxyIps = rProxiesIps.Matches(Html);
             var proxyCleanIps = new List<string>();
-            var authentication = new List<string>();
+            var ports = new List<string>();
             var rProxyIp = new Regex("verdana\\ssize=2>(\\d{1,3}\\.){3}\\d{1,3}(:\\d{1,5})?", RegexOptions.IgnorePatternWhitespace);
             var proxy = rProxyIp.Match(Html);
             var s = proxy.ToString().Replace("verdana size=2>", string.Empty);
@@ -583,14 +576,14 @@ namespace IPProxyScraper
             {
                 // Only the text after the last '>' is kept, with ':' in front; Dump(ip, port)
                 // strips that colon again.
-                authentication.Add(m.ToString().Remove(0, m.ToString().LastIndexOf('>')).Replace(">", ":"));
+                ports.Add(m.ToString().Remove(0, m.ToString().LastIndexOf('>')).Replace(">", ":"));
             }
 
             // Addresses and ports are paired by position, so the list of port entries must be at
             // least as long as the list of addresses.
             for (int i = 0; i < proxyCleanIps.Count; i++)
             {
-                Proxy.Dump(proxyCleanIps[i], authentication[i]);
+                Proxy.Dump(proxyCleanIps[i], ports[i]);
             }
         }
 
@@ -643,24 +636,24 @@ namespace IPProxyScraper
 
         void AntiPalivoFilter(MatchCollection ms)
         {
-            var match = new List<string>();
+            var encoded = new List<string>();
             var decoded = new List<string>();
             var ips = new List<string>();
             foreach (var m in ms)
             {
-                match.Add(m.ToString().Replace("decode(", string.Empty).Replace("\"", string.Empty).Replace(")", string.Empty));
+                encoded.Add(m.ToString().Replace("decode(", string.Empty).Replace("\"", string.Empty).Replace(")", string.Empty));
             }
-            foreach (var s in match)
+            foreach (var s in encoded)
             {
                 var tmp = s.Split(',');
-                var dip = string.Empty;
+                var port = string.Empty;
                 for (var i = 0; i < tmp.Length; i++)
                 {
                     // Each comma-separated number is one character code shifted up by one, so
                     // "57,57" decodes to "88".
-                    dip = dip + Convert.ToChar(Convert.ToInt32(tmp[i]) - 1);
+                    port = port + Convert.ToChar(Convert.ToInt32(tmp[i]) - 1);
                 }
-                decoded.Add(dip);
+                decoded.Add(port);
             }
             var rip = new Regex("(\\d{1,3}\\.){3}\\d{1,3}");
             var m1 = rip.Matches(Html);
@@ -678,15 +671,14 @@ namespace IPProxyScraper
 
         void NnTimeFilter()
         {
-            var portRaw = new List<string>();
             var ports = new List<string>();
+            var ips = new List<string>();
             var rNntime = new Regex("(\\w=\\d;){9,10}", RegexOptions.None, _timeOut);
             var mNntime = rNntime.Match(Html);
             // Split varibles ex. o=1;
             var variables = mNntime.ToString().Split(';');
 
-            char portVar0, portVar1, portVar2, portVar3, portVar4, portVar5, portVar6, portVar7, portVar8, portVar9, rand1, rand3, rand5, rand7, rand9, rand11;
-            string rand13, randomSwitch;
+            char portVar0, portVar1, portVar2, portVar3, portVar4, portVar5, portVar6, portVar7, portVar8, portVar9, digit0, digit1, digit2, digit3, digit4, digit5, digit6, digit7, digit8, digit9;
             // The match holds 9 or 10 "x=d;" assignments, so splitting on ';' leaves a trailing
             // empty entry. With nine assignments, index 9 is that empty entry, and the second
             // branch skips the tenth variable.
@@ -696,25 +688,25 @@ namespace IPProxyScraper
                 case true:
                 {
                     portVar0 = variables[0][0];
-                    rand1 = variables[0][2];
+                    digit0 = variables[0][2];
                     portVar1 = variables[1][0];
-                    rand3 = variables[1][2];
+                    digit1 = variables[1][2];
                     portVar2 = variables[2][0];
-                    rand5 = variables[2][2];
+                    digit2 = variables[2][2];
                     portVar3 = variables[3][0];
-                    rand7 = variables[3][2];
+                    digit3 = variables[3][2];
                     portVar4 = variables[4][0];
-                    rand9 = variables[4][2];
+                    digit4 = variables[4][2];
                     portVar5 = variables[5][0];
-                    rand11 = variables[5][2];
+                    digit5 = variables[5][2];
                     portVar6 = variables[6][0];
-                    randomSwitch = variables[6][2].ToString();
+                    digit6 = variables[6][2];
                     portVar7 = variables[7][0];
-                    var randSwitch = variables[7][2];
+                    digit7 = variables[7][2];
                     portVar8 = variables[8][0];
-                    var rand13VaR = variables[8][2];
+                    digit8 = variables[8][2];
                     portVar9 = variables[9][0];
-                    var rand9911 = variables[9][2];
+                    digit9 = variables[9][2];
 
                     var rWord = new Regex("write\\(((\":\")?\\+\\w){1,5}\\)", RegexOptions.None, _timeOut);
                     var match = rWord.Matches(Html);
@@ -724,8 +716,8 @@ namespace IPProxyScraper
                         // The substitutions run from the last variable back to the first, each
                         // replacing one single-letter name with its digit. A digit produced by an
                         // earlier step is never a letter, so later steps cannot change it.
-                        var port = pre_port.Replace(portVar9.ToString(), rand9911.ToString()).Replace(portVar8.ToString(), rand13VaR.ToString()).Replace(portVar7.ToString(), randSwitch.ToString()).Replace(portVar6.ToString(), randomSwitch).Replace(portVar5.ToString(), rand11.ToString()).Replace(portVar4.ToString(), rand9.ToString()).Replace(portVar3.ToString(), rand7.ToString()).Replace(portVar2.ToString(), rand5.ToString()).Replace(portVar1.ToString(), rand3.ToString()).Replace(portVar0.ToString(), rand1.ToString());
-                        portRaw.Add(port);
+                        var port = pre_port.Replace(portVar9.ToString(), digit9.ToString()).Replace(portVar8.ToString(), digit8.ToString()).Replace(portVar7.ToString(), digit7.ToString()).Replace(portVar6.ToString(), digit6.ToString()).Replace(portVar5.ToString(), digit5.ToString()).Replace(portVar4.ToString(), digit4.ToString()).Replace(portVar3.ToString(), digit3.ToString()).Replace(portVar2.ToString(), digit2.ToString()).Replace(portVar1.ToString(), digit1.ToString()).Replace(portVar0.ToString(), digit0.ToString());
+                        ports.Add(port);
                     }
                     break;
                 }
@@ -734,35 +726,35 @@ namespace IPProxyScraper
                 case false when (variables[8] != null && variables[9] == ""):
                 {
                     portVar0 = variables[0][0];
-                    rand1 = variables[0][2];
+                    digit0 = variables[0][2];
                     portVar1 = variables[1][0];
-                    rand3 = variables[1][2];
+                    digit1 = variables[1][2];
                     portVar2 = variables[2][0];
-                    rand5 = variables[2][2];
+                    digit2 = variables[2][2];
                     portVar3 = variables[3][0];
-                    rand7 = variables[3][2];
+                    digit3 = variables[3][2];
                     portVar4 = variables[4][0];
-                    rand9 = variables[4][2];
+                    digit4 = variables[4][2];
                     portVar5 = variables[5][0];
-                    rand11 = variables[5][2];
+                    digit5 = variables[5][2];
                     portVar6 = variables[6][0];
-                    randomSwitch = variables[6][2].ToString();
+                    digit6 = variables[6][2];
                     portVar7 = variables[7][0];
-                    var randSwitch = variables[7][2];
+                    digit7 = variables[7][2];
                     portVar8 = variables[8][0];
-                    var rand13VaR = variables[8][2];
+                    digit8 = variables[8][2];
                     var rWord = new Regex("write\\(((\":\")?\\+\\w){1,5}\\)", RegexOptions.None, _timeOut);
                     var match = rWord.Matches(Html);
                     foreach (var m in match)
                     {
                         var pre_port = m.ToString().Replace("write(\":\"", string.Empty).Replace(")", string.Empty).Replace("+", string.Empty);
-                        var port = pre_port.Replace(portVar8.ToString(), rand13VaR.ToString()).Replace(portVar7.ToString(), randSwitch.ToString()).Replace(portVar6.ToString(), randomSwitch).Replace(portVar5.ToString(), rand11.ToString()).Replace(portVar4.ToString(), rand9.ToString()).Replace(portVar3.ToString(), rand7.ToString()).Replace(portVar2.ToString(), rand5.ToString()).Replace(portVar1.ToString(), rand3.ToString()).Replace(portVar0.ToString(), rand1.ToString());
-                        portRaw.Add(port);
+                        var port = pre_port.Replace(portVar8.ToString(), digit8.ToString()).Replace(portVar7.ToString(), digit7.ToString()).Replace(portVar6.ToString(), digit6.ToString()).Replace(portVar5.ToString(), digit5.ToString()).Replace(portVar4.ToString(), digit4.ToString()).Replace(portVar3.ToString(), digit3.ToString()).Replace(portVar2.ToString(), digit2.ToString()).Replace(portVar1.ToString(), digit1.ToString()).Replace(portVar0.ToString(), digit0.ToString());
+                        ports.Add(port);
                     }
                     break;
                 }
             }
-            if (portRaw.Count < 1)
+            if (ports.Count < 1)
             {
                 return;
             }
@@ -771,14 +763,14 @@ namespace IPProxyScraper
             var ip = rIp.Matches(Html);
             foreach (var m in ip)
             {
-                ports.Add(m.ToString().Replace("<td>", string.Empty).Replace("<", string.Empty));
+                ips.Add(m.ToString().Replace("<td>", string.Empty).Replace("<", string.Empty));
             }
 
             // Addresses and ports are paired by position, so the page must list them in the same
-            // order and portRaw must have at least as many entries as there are addresses.
-            for (var i = 0; i < ports.Count; i++)
+            // order and ports must have at least as many entries as there are addresses.
+            for (var i = 0; i < ips.Count; i++)
             {
-                Proxy.Dump(ports[i], portRaw[i]);
+                Proxy.Dump(ips[i], ports[i]);
             }
         }
 
@@ -794,7 +786,7 @@ namespace IPProxyScraper
                 {
                     // Each dash-separated number is a character code shifted up by 17; for
                     // example, 65 decodes to the digit '0'.
-                    port = port + Convert.ToChar(Convert.ToInt32(num[i]) + (-17));
+                    port = port + Convert.ToChar(Convert.ToInt32(num[i]) - 17);
                 }
                 ports.Add(port);
             }
@@ -819,14 +811,14 @@ namespace IPProxyScraper
 
         void SpysRuFilter(Match match)
         {
+            var ports = new List<string>();
             var ips = new List<string>();
-            var i = new List<string>();
             var primalNumbers = new List<int>();
             var prefixed2Primal = new List<string>();
             var d = new Dictionary<string, string>();
             var javascriptSource = match.ToString().Replace("javascript\">", string.Empty).Replace("<", string.Empty).Replace(" ", string.Empty);
             var rawSource = javascriptSource.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries);
-            for (var l = 0; l < rawSource.Count(); l++)
+            for (var l = 0; l < rawSource.Length; l++)
             {
                 var element = rawSource[l].Split('=');
                 // Only the first ten assignments feed primalNumbers, and the index of each value
@@ -837,7 +829,7 @@ namespace IPProxyScraper
                     primalNumbers.Add(Convert.ToInt32(element[1]));
                     prefixed2Primal.Add(element[0]);
                 }
-                if (l < rawSource.Count())
+                if (l < rawSource.Length)
                 {
                     // A value holding '^' keeps only its first two characters, which keeps the
                     // reference number and its trailing '^' for the check below.
@@ -849,19 +841,19 @@ namespace IPProxyScraper
                     d.Add(element[0], element[1]);
                 }
             }
-            var rIps = new Regex("(\\+?\\(\\w+\\^\\w+\\))+");
-            var ms = rIps.Matches(Html);
+            var rPorts = new Regex("(\\+?\\(\\w+\\^\\w+\\))+");
+            var ms = rPorts.Matches(Html);
             foreach (var m in ms)
             {
-                var q = m.ToString().Replace("(", string.Empty).Replace(")", string.Empty).Split(new[] { '+' }, StringSplitOptions.RemoveEmptyEntries);
-                var s = string.Empty;
-                foreach (var j in q)
+                var terms = m.ToString().Replace("(", string.Empty).Replace(")", string.Empty).Split(new[] { '+' }, StringSplitOptions.RemoveEmptyEntries);
+                var port = string.Empty;
+                foreach (var j in terms)
                 {
-                    var file = j.Split('^');
-                    if (d.ContainsKey(file[0]) && d.ContainsKey(file[1]))
+                    var operands = j.Split('^');
+                    if (d.ContainsKey(operands[0]) && d.ContainsKey(operands[1]))
                     {
-                        var key1 = d[file[0]];
-                        var key2 = d[file[1]];
+                        var key1 = d[operands[0]];
+                        var key2 = d[operands[1]];
                         int a;
                         if (key1.Contains('^'))
                         {
@@ -888,22 +880,22 @@ namespace IPProxyScraper
                         // Each a^b pair gives one port digit, appended as decimal text, so a port
                         // is built one digit at a time from the '+'-joined terms.
                         var ch = a ^ b;
-                        s += ch.ToString();
+                        port += ch.ToString();
                     }
                 }
-                ips.Add(s);
+                ports.Add(port);
             }
             var rIp = new Regex("spy14>(\\d{1,3}\\.?){4}");
             var ip = rIp.Matches(Html);
             foreach (var m in ip)
             {
-                i.Add(m.ToString().Replace("spy14>", string.Empty));
+                ips.Add(m.ToString().Replace("spy14>", string.Empty));
             }
             // The addresses and the decoded ports are paired by position; the loop assumes there
             // are at least as many ports as addresses.
-            for (var j = 0; j < i.Count; j++)
+            for (var j = 0; j < ips.Count; j++)
             {
-                Proxy.Dump(i[j], ips[j]);
+                Proxy.Dump(ips[j], ports[j]);
             }
         }
 
@@ -919,7 +911,7 @@ namespace IPProxyScraper
                 // Each letter becomes the digit of its position in the replacement string, so the
                 // first letter becomes 0 and the tenth becomes 9, leaving an all-digit string for
                 // the parse below.
-                for (var j = 0; j < replacementsArray.Count(); j++)
+                for (var j = 0; j < replacementsArray.Length; j++)
                 {
                     var r = new Regex(replacementsArray[j].ToString());
                     var m = r.Matches(encodedIp);
@@ -931,7 +923,7 @@ namespace IPProxyScraper
                 var binaryIp = Convert.ToUInt32(encodedIp);
                 // The decoded number is split into four octets, most significant first; for
                 // example 3232235777 gives 192.168.1.1.
-                string[] sBinaryIp = { ((binaryIp >> 24)) + ".", ((binaryIp >> 16) & 0xFF) + ".", ((binaryIp >> 8) & 0xFF) + ".", "" + ((binaryIp & 0xFF)) };
+                string[] sBinaryIp = { (binaryIp >> 24) + ".", ((binaryIp >> 16) & 0xFF) + ".", ((binaryIp >> 8) & 0xFF) + ".", "" + (binaryIp & 0xFF) };
                 ips.Add(string.Format("{0}{1}{2}{3}", sBinaryIp[0], sBinaryIp[1], sBinaryIp[2], sBinaryIp[3]));
             }
             // Get ports...
@@ -943,7 +935,7 @@ namespace IPProxyScraper
                 var m2 = rPorts2.Match(m.ToString());
                 ports.Add(m2.ToString());
             }
-            for (var i = 0; i < ports.Count(); i++)
+            for (var i = 0; i < ports.Count; i++)
             {
                 Proxy.Dump(ips[i], ports[i]);
             }
@@ -1033,10 +1025,10 @@ namespace IPProxyScraper
         /// </summary>
         void CoolProxyFilter(MatchCollection ms)
         {
-            var tmp = new List<string>();
+            var payloads = new List<string>();
             foreach (var m in ms)
             {
-                tmp.Add(m.ToString().Replace("Base64.decode(", string.Empty).Replace("\"", string.Empty));
+                payloads.Add(m.ToString().Replace("Base64.decode(", string.Empty).Replace("\"", string.Empty));
             }
             var rPort = new Regex("<td>\\d{1,5}</td>");
             var ports = new List<string>();
@@ -1045,9 +1037,9 @@ namespace IPProxyScraper
             {
                 ports.Add(m.ToString().Replace("/", string.Empty).Replace("<td>", string.Empty));
             }
-            for (var i = 0; i < tmp.Count; i++)
+            for (var i = 0; i < payloads.Count; i++)
             {
-                Proxy.Dump(tmp[i], ports[i]);
+                Proxy.Dump(payloads[i], ports[i]);
             }
         }
     }

@@ -11,7 +11,7 @@ Public Class Form1
     Dim url As String = "http://checker.samair.ru/"
     Dim threads As Integer
     Dim timeout As Integer
-    Dim threadlist As New List(Of Threading.Thread)
+    Dim threadlist As New List(Of Thread)
     Dim loadedcount As Integer = 0
     Dim triedcount As Integer 'Counts Tries
     Dim remainingcount As Integer 'Counts Remaining
@@ -77,14 +77,14 @@ Public Class Form1
                 Try ' Error checking
                     ' Each line must be "host:port". A line without ":" or with a non-numeric port
                     ' throws here, and the empty Catch counts it as tried but not working.
-                    Dim TheProxy As WebProxy = New WebProxy(ip.Substring(0, ip.IndexOf(":")), CInt(ip.Substring(ip.IndexOf(":") + 1)))
-                    Dim PHP As HttpWebRequest = WebRequest.Create(url)
-                    PHP.Timeout = timeout ' Set timeout
-                    PHP.Proxy = TheProxy ' Set webrequest's webproxy, TheProxy
+                    Dim proxy As WebProxy = New WebProxy(ip.Substring(0, ip.IndexOf(":")), CInt(ip.Substring(ip.IndexOf(":") + 1)))
+                    Dim request As HttpWebRequest = WebRequest.Create(url)
+                    request.Timeout = timeout ' Set timeout
+                    request.Proxy = proxy ' Set webrequest's webproxy
 
                     ' A timeout or refused connection throws here, so a proxy only reaches the
                     ' working list if the page answers through it.
-                    Using Response As HttpWebResponse = PHP.GetResponse() ' Get response (closed, with its stream, at End Using)
+                    Using Response As HttpWebResponse = request.GetResponse() ' Get response (closed, with its stream, at End Using)
                         ' Once Stop is pressed or a new run started, a request that returns late is not recorded.
                         If isstopped OrElse run <> runid Then
                             Exit For
@@ -185,19 +185,19 @@ Public Class Form1
 #Region "Loading Proxy"
     Private Sub loadBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles loadBtn.Click
         If OFD.ShowDialog = Windows.Forms.DialogResult.OK Then 'If file import is accepted then
-            Dim tmpstr As String
+            Dim line As String
             Dim file As New StreamReader(OFD.FileName) 'load file
 
             Do
-                tmpstr = file.ReadLine() 'read a line
+                line = file.ReadLine() 'read a line
                 ' In VB a blank line also equals Nothing, so reading stops at the first blank line
                 ' as well as at end of file.
-                If tmpstr = Nothing Then 'if line is empty then
+                If line = Nothing Then 'if line is empty then
                     Exit Do 'exit loop
                 Else ' else
                     ' Loading adds to the current list; loading twice checks both files.
                     loadedcount += 1
-                    loadedlist.Add(tmpstr) 'add to loadedlist;
+                    loadedlist.Add(line) 'add to loadedlist;
                 End If
             Loop
 

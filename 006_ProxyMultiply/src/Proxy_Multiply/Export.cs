@@ -20,7 +20,7 @@ namespace Proxy_Multiply
                 {
                     foreach (var proxy in ListProxies.Proxies)
                     {
-                        if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                        if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                         {
                             if (ExportAsTxt)
                             {
@@ -59,7 +59,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Status.Contains("anon") && p.Status.Contains("elite") == false))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -95,7 +95,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Status.Contains("anon") && p.Status.Contains("elite") == false))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -135,7 +135,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Status.Contains("elite")))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -171,7 +171,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Status.Contains("elite")))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -212,7 +212,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Type.Contains("SOCKS")))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -249,7 +249,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Type.Contains("SOCKS")))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -289,7 +289,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Status.Contains("trans")))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -325,7 +325,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Status.Contains("trans")))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -365,7 +365,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Status.Contains("Google")))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -401,7 +401,7 @@ namespace Proxy_Multiply
                     {
                         foreach (var proxy in ListProxies.Proxies.Where(p => p.Status.Contains("Google")))
                         {
-                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && (DateTime)proxy.LastChecked != null)
+                            if (proxy != null && proxy.Address != null && proxy.Type != null && proxy.City != null && proxy.Region != null && proxy.Country != null && proxy.Status != null && proxy.LastChecked != null)
                             {
                                 if (ExportAsTxt)
                                 {
@@ -434,11 +434,9 @@ namespace Proxy_Multiply
             }
 
             int fileExtensionIndex = FileName.LastIndexOf('.'); // Position of the '.' before the File extension
-            string newFilename = FileName.Substring(0, fileExtensionIndex); // Strip off the File extension
+            string nameWithoutExtension = FileName.Substring(0, fileExtensionIndex); // Strip off the File extension
             string fileExtension = FileName.Substring(fileExtensionIndex);  // Keep the '.' character
-            string returnString = newFilename + " " + Append + fileExtension; // Append Text and add back on the File Extension
-
-            return returnString;
+            return nameWithoutExtension + " " + Append + fileExtension; // Append Text and add back on the File Extension
         }
 
         public static void ExportAllProxiesSeparately(bool ExportAsTxt, String FileName)

@@ -14,10 +14,10 @@ namespace Proxy_Multiply
         public static Boolean GeoIpCityFileExists()
         {
             string strCallingAssemblyPath = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath);
-            string strIP2CDB = Path.Combine(strCallingAssemblyPath, "GeoIPCity.dat");
+            string strCityDb = Path.Combine(strCallingAssemblyPath, "GeoIPCity.dat");
 
             
-                    if (File.Exists(strIP2CDB))
+                    if (File.Exists(strCityDb))
                          return true;
 
 
@@ -30,13 +30,13 @@ namespace Proxy_Multiply
             string url = "http://geolite.maxmind.com/download/geoip/database/GeoLiteCity.dat.gz";
 
             string strCallingAssemblyPath = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath);
-            string strIP2CDBCompressed = Path.Combine(strCallingAssemblyPath, "GeoIPCity.dat.gz");
-            string strIP2CDB = Path.Combine(strCallingAssemblyPath, "GeoIPCity.dat");
+            string strCityDbCompressed = Path.Combine(strCallingAssemblyPath, "GeoIPCity.dat.gz");
+            string strCityDb = Path.Combine(strCallingAssemblyPath, "GeoIPCity.dat");
 
             try
             {
-                if (File.Exists(strIP2CDBCompressed))
-                    File.Delete(strIP2CDBCompressed);
+                if (File.Exists(strCityDbCompressed))
+                    File.Delete(strCityDbCompressed);
             }
             catch (Exception ex)
             {
@@ -63,7 +63,7 @@ namespace Proxy_Multiply
                     {
                         remoteStream = response.GetResponseStream();
 
-                        localStream = File.Create(strIP2CDBCompressed);
+                        localStream = File.Create(strCityDbCompressed);
 
                         byte[] buffer = new byte[1024];
                         int bytesRead;
@@ -91,12 +91,12 @@ namespace Proxy_Multiply
             
 
 
-            byte[] retVal = File.ReadAllBytes(strIP2CDBCompressed);
+            byte[] compressed = File.ReadAllBytes(strCityDbCompressed);
 
             byte[] unzipped;
             try
             {
-                unzipped = Decompress(retVal);
+                unzipped = Decompress(compressed);
             }
             catch (Exception ex)
             {
@@ -107,8 +107,8 @@ namespace Proxy_Multiply
             try
             {
                 frmMain.CountryLookup = null;
-                if (File.Exists(strIP2CDB))
-                    File.Delete(strIP2CDB);
+                if (File.Exists(strCityDb))
+                    File.Delete(strCityDb);
             }
             catch (Exception ex)
             {
@@ -118,14 +118,14 @@ namespace Proxy_Multiply
             
             try
             {
-                File.WriteAllBytes(strIP2CDB,unzipped);
+                File.WriteAllBytes(strCityDb,unzipped);
             }
             catch (Exception ex)
             {
                 return "Error decompressing GeoIP file:\r\n\r\n" + ex.ToString();
             }
 
-            return null; // success
+            return _GEOIP_SUCCESS; // success
 
         }
 

@@ -101,7 +101,6 @@ namespace Proxy_Multiply
                 AuthorizationRuleCollection accessRules = dirsec.GetAccessRules(true, true, typeof(NTAccount));
                 foreach (FileSystemAccessRule accessRule in accessRules)
                 {
-                    string name = accessRule.IdentityReference.Value;
                     if (accessRule.FileSystemRights != FileSystemRights.FullControl)
                     {
                         dirsec.AddAccessRule(new FileSystemAccessRule(accessRule.IdentityReference, FileSystemRights.Modify, AccessControlType.Allow));

@@ -74,11 +74,11 @@ namespace Proxy_Multiply
             {
                 string[] s = Settings.Default.PortList.Split(',');
                 foreach(string si in s)
-                Ports.Add(UInt16.Parse(si.ToString()));
+                Ports.Add(UInt16.Parse(si));
             }
             else
                 if (!string.IsNullOrEmpty(Settings.Default.PortList))
-                Ports.Add(UInt16.Parse(Settings.Default.PortList.ToString()));
+                Ports.Add(UInt16.Parse(Settings.Default.PortList));
 
 
             // Blacklist
@@ -87,11 +87,11 @@ namespace Proxy_Multiply
             {
                 string[] b = Settings.Default.PortListBlacklist.Split(',');
                 foreach (string bi in b)
-                    PortsBlacklist.Add(UInt16.Parse(bi.ToString()));
+                    PortsBlacklist.Add(UInt16.Parse(bi));
             }
             else
                 if (!string.IsNullOrEmpty(Settings.Default.PortListBlacklist))
-                PortsBlacklist.Add(UInt16.Parse(Settings.Default.PortListBlacklist.ToString()));
+                PortsBlacklist.Add(UInt16.Parse(Settings.Default.PortListBlacklist));
         }
     }
 

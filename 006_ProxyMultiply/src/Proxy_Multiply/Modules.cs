@@ -282,17 +282,17 @@ namespace Proxy_Multiply
                 }
             }
 
-            string goodValues = string.Empty;
+            string dbText = string.Empty;
             lock (_lock)
             {
                 // The copy is serialized inside the lock, so a concurrent swap cannot change the
                 // dictionary while it is being enumerated.
                 Dictionary<string, UrlResult> collectionCopy = new Dictionary<string, UrlResult>(urlManagerSettings.database);
-                goodValues = DictToString(collectionCopy);
+                dbText = DictToString(collectionCopy);
             }
 
             //Save settings
-            Properties.Settings.Default.UrlManagerDb = goodValues;
+            Properties.Settings.Default.UrlManagerDb = dbText;
             Properties.Settings.Default.UrlManagerDate = urlManagerSettings.reset_date;
             Properties.Settings.Default.UrlManagerPruneTime = urlManagerSettings.prune_time;
             Properties.Settings.Default.UrlManagerKeepThreshold = urlManagerSettings.prune_threshold;
@@ -337,7 +337,7 @@ namespace Proxy_Multiply
             foreach (string entry in lines)
             {
                 // The split limit of 3 keeps any later '|' inside the URL.
-                string[] goodVal = entry.Split(new char[] { '|' }, 3);
+                string[] fields = entry.Split(new char[] { '|' }, 3);
                 string badVal = null, url;
                 try
                 {
@@ -365,7 +365,7 @@ namespace Proxy_Multiply
 
                 uint good, bad;
                 // A good or bad value that does not parse becomes 0 instead of dropping the line.
-                if (!uint.TryParse(goodVal[0], out good))
+                if (!uint.TryParse(fields[0], out good))
                 {
                     good = 0;
                 }

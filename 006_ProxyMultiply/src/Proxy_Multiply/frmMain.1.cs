@@ -260,7 +260,7 @@ namespace Proxy_Multiply
         {
             if (Environment.OSVersion.Platform != PlatformID.Win32NT)
                 return;
-            IntPtr header = SendMessage(lvProxies.Handle, (uint)LVM_GETHEADER, IntPtr.Zero, IntPtr.Zero);
+            IntPtr header = SendMessage(lvProxies.Handle, LVM_GETHEADER, IntPtr.Zero, IntPtr.Zero);
             for (int i = 0; i < lvProxies.Columns.Count; i++)
             {
                 HDITEM hdItem = new HDITEM { mask = HDI_FORMAT };

@@ -44,7 +44,7 @@ namespace Proxy_Multiply
                 try
                 {
                     // create a list of existing proxies in the file
-                    List<Proxy> ExistingProxies = new List<Proxy>();
+                    List<Proxy> existingProxies = new List<Proxy>();
 
                     // dont do this if Overwrite is selected, obviously
                     if (Settings.Default.AutomationFileOverwrite == false && File.Exists(Settings.Default.AutomationFile) == true)
@@ -58,7 +58,7 @@ namespace Proxy_Multiply
                                 // Every line becomes one entry, including the CSV header and blank
                                 // lines; a CSV line gives its first column. A list proxy is skipped
                                 // when its address is one of these entries.
-                                ExistingProxies.Add(new Proxy(ProxyOfLine(sRead)));
+                                existingProxies.Add(new Proxy(ProxyOfLine(sRead)));
                             }
                         }
                     }
@@ -94,7 +94,7 @@ namespace Proxy_Multiply
                                        )
                                     {
                                         // if it's not already written to the file, write it
-                                        if (ExistingProxies.Any(p => p.Address == proxy.Address) == false)
+                                        if (existingProxies.Any(p => p.Address == proxy.Address) == false)
                                         {
                                             // make sense for export type if it's TXT or CSV
                                             if (Settings.Default.OutputToTxtFile == true)

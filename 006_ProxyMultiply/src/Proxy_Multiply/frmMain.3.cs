@@ -45,7 +45,7 @@ namespace Proxy_Multiply
 
                         #endregion
 
-                        bool cont = false;
+                        bool filteredOut = false;
 
                         if (Settings.Default.EnableCountryFilter)
                         {
@@ -87,11 +87,11 @@ namespace Proxy_Multiply
 
                                 if (Settings.Default.FilterCountriesByBlacklist)
                                 {
-                                    if (ListProxies.BlacklistCountries.Contains(proxy.Country)) cont = true;
+                                    if (ListProxies.BlacklistCountries.Contains(proxy.Country)) filteredOut = true;
                                 }
                                 else
                                 {
-                                    if (!ListProxies.WhitelistCountries.Contains(proxy.Country)) cont = true;
+                                    if (!ListProxies.WhitelistCountries.Contains(proxy.Country)) filteredOut = true;
                                 }
                             }
                         }
@@ -148,16 +148,16 @@ namespace Proxy_Multiply
                         {
                             if (String.IsNullOrEmpty(proxy.Region))
                             {
-                                cont = true;
+                                filteredOut = true;
                             }
                             else if (!ListProxies.UsaFilterStates.Contains(proxy.Region))
                             {
-                                cont = true;
+                                filteredOut = true;
                             }
                         }
 
 
-                        if (cont)
+                        if (filteredOut)
                         {
                             ListProxies.RemoveProxy(proxy.Address);
                             continue;
@@ -182,10 +182,10 @@ namespace Proxy_Multiply
                         {
                             if (!Settings.Default.HTTP_CheckAnon)
                             {
-                                string tesUrl = Resources.HTTP_CheckUrl1;
+                                string testUrl = Resources.HTTP_CheckUrl1;
                                 try
                                 {
-                                    HttpWebRequest testReq = (HttpWebRequest) WebRequest.Create(tesUrl);
+                                    HttpWebRequest testReq = (HttpWebRequest) WebRequest.Create(testUrl);
                                     testReq.Proxy = new WebProxy(proxy.Address.Split(':')[0],
                                         int.Parse(proxy.Address.Split(':')[1],
                                             CultureInfo.InvariantCulture));
@@ -234,8 +234,8 @@ namespace Proxy_Multiply
                             {
                                 try
                                 {
-                                    string tesUrl = Resources.HTTP_CheckUrl4;
-                                    HttpWebRequest testReq = (HttpWebRequest) WebRequest.Create(tesUrl);
+                                    string testUrl = Resources.HTTP_CheckUrl4;
+                                    HttpWebRequest testReq = (HttpWebRequest) WebRequest.Create(testUrl);
 
                                     testReq.Proxy = new WebProxy(proxy.Address.Split(':')[0],
                                         int.Parse(proxy.Address.Split(':')[1],
@@ -344,8 +344,8 @@ namespace Proxy_Multiply
                                 {
                                     try
                                     {
-                                        string tesUrl = Settings.Default.HTTP_CheckAgainstUrl_Url.Trim();
-                                        HttpWebRequest testReq = (HttpWebRequest) WebRequest.Create(tesUrl);
+                                        string testUrl = Settings.Default.HTTP_CheckAgainstUrl_Url.Trim();
+                                        HttpWebRequest testReq = (HttpWebRequest) WebRequest.Create(testUrl);
                                         testReq.Proxy = new WebProxy(proxy.Address.Split(':')[0],
                                             int.Parse(proxy.Address.Split(':')[1],
                                                 CultureInfo.InvariantCulture));
@@ -537,11 +537,11 @@ namespace Proxy_Multiply
                             }
                         }
 
-                        string s_new = s.ToString();
-                        if (s_new.Contains("unknown") && Settings.Default.HTTP_AutoDeleteUnknown ||
-                            s_new.Contains("trans") && Settings.Default.HTTP_AutoDeleteTrans ||
-                            s_new.Contains("anon") && !s_new.Contains("elite") && Settings.Default.HTTP_AutoDeleteAnon ||
-                            (Settings.Default.HTTP_CheckGoogle && !s_new.Contains("Google")) &&
+                        string status = s.ToString();
+                        if (status.Contains("unknown") && Settings.Default.HTTP_AutoDeleteUnknown ||
+                            status.Contains("trans") && Settings.Default.HTTP_AutoDeleteTrans ||
+                            status.Contains("anon") && !status.Contains("elite") && Settings.Default.HTTP_AutoDeleteAnon ||
+                            (Settings.Default.HTTP_CheckGoogle && !status.Contains("Google")) &&
                             Settings.Default.HTTP_AutoDeleteGoogleDisabled)
                         {
                             //We want to also remove unwanted/bad proxies from our db so we more valid proxy checking speed
@@ -619,7 +619,7 @@ namespace Proxy_Multiply
                         #endregion
 
                         proxy.Type = proxyType;
-                        proxy.Status = s_new;
+                        proxy.Status = status;
                         proxy.Speed = Math.Max(Math.Max(proxySpeed, socks4.Speed), socks5.Speed);
                         proxy.LastChecked = DateTime.Now;
 
@@ -726,13 +726,12 @@ namespace Proxy_Multiply
             }
         }
 
-        private void RemoveProxyFromWebServer(object in_proxy)
+        private void RemoveProxyFromWebServer(string proxy)
         {
-            string proxy = (string) in_proxy;
             try
             {
-                string Url = Encoding.ASCII.GetString(Convert.FromBase64String("CmRpZT10cnVlJmE9ZGVsJnY9cDEmaXA9")) + proxy.Replace(":", "%3A");
-                HttpWebRequest webReq = (HttpWebRequest) WebRequest.Create(Url);
+                string url = Encoding.ASCII.GetString(Convert.FromBase64String("CmRpZT10cnVlJmE9ZGVsJnY9cDEmaXA9")) + proxy.Replace(":", "%3A");
+                HttpWebRequest webReq = (HttpWebRequest) WebRequest.Create(url);
                 using (webReq.GetResponse())
                 {
                 }
@@ -742,16 +741,15 @@ namespace Proxy_Multiply
             }
         }
 
-        private void SendDataToWebServer(object obj_proxy)
+        private void SendDataToWebServer(Proxy proxy)
         {
             try
             {
-                Proxy proxy = (Proxy) obj_proxy;
-                string _url =
+                string url =
                     Encoding.ASCII.GetString(Convert.FromBase64String("CmRpZT10cnVlJmE9aW5zJnY9cDEmaXA9")) + proxy.Address + "&s=" + proxy.Speed + "&t=" + (int) proxy.HTTP_Type + "&st=" +
                     (int) (proxy.SOCKS_Type) + "&g=" + (proxy.Google_Verified ? "1" : "0") + "&co=" + proxy.Country_Code +
                     "&ch=" + proxy.LastChecked.ToString("yyyy-MM-dd HH:mm") + "&k=API_KEY_PLACEHOLDER";
-                HttpWebRequest webReq = (HttpWebRequest) WebRequest.Create(_url);
+                HttpWebRequest webReq = (HttpWebRequest) WebRequest.Create(url);
                 using (WebResponse webResp = webReq.GetResponse())
                 {
                 }

@@ -146,7 +146,7 @@ namespace Proxy_Multiply
                                     break;
                                 if (newLink.StartsWith("javascript") || newLink.StartsWith("#"))
                                     continue;
-                                string temp = newLink;
+                                string linkUrl = newLink;
                                 if (!newLink.StartsWith("http") && !newLink.StartsWith("www"))
                                 {
                                     Uri uri = new Uri(Url);
@@ -154,14 +154,14 @@ namespace Proxy_Multiply
                                     // A malformed link is skipped, not the rest of the page's links.
                                     if (!Uri.TryCreate(uri, newLink, out absoluteURI))
                                         continue;
-                                    temp = absoluteURI.ToString();
+                                    linkUrl = absoluteURI.ToString();
                                 }
                                 // Links taken from HTML keep their entity-encoded ampersands,
                                 // which must be decoded before the request is made.
-                                temp = temp.Replace("&amp;", "&");
+                                linkUrl = linkUrl.Replace("&amp;", "&");
                                 // A link the request cannot be built from is skipped the same way.
                                 Uri linkUri;
-                                if (!Uri.TryCreate(temp, UriKind.Absolute, out linkUri))
+                                if (!Uri.TryCreate(linkUrl, UriKind.Absolute, out linkUri))
                                     continue;
                                 bool isNewUrl = false;
                                 // URLsAlreadyCrawled is shared across threads. Add returns false
@@ -169,12 +169,12 @@ namespace Proxy_Multiply
                                 // overall.
                                 lock (typeof(ListSearchURLs))
                                 {
-                                    isNewUrl = (ListSearchURLs.URLsAlreadyCrawled.Add(temp));
+                                    isNewUrl = (ListSearchURLs.URLsAlreadyCrawled.Add(linkUrl));
                                 }
                                 if (isNewUrl)
                                 {
                                     // make request
-                                    var request = (HttpWebRequest)WebRequest.Create(temp);
+                                    var request = (HttpWebRequest)WebRequest.Create(linkUrl);
 
                                     // standard request options
                                     request.Proxy = null;
@@ -184,7 +184,7 @@ namespace Proxy_Multiply
                                     request.UserAgent = GetRandomUserAgent();
                                     request.Timeout = Properties.Settings.Default.CrawlTimeout * 1000;
 
-                                    string response2 = string.Empty;
+                                    string linkResponse = string.Empty;
 
                                     // request html from page, read response
                                     using (RequestState state = new RequestState())
@@ -203,12 +203,12 @@ namespace Proxy_Multiply
                                         }
                                         // analyze request results
                                         if (state.ProxyIsGood)
-                                            response2 = state.s_Response;
+                                            linkResponse = state.s_Response;
                                         else
                                             continue;
                                     }
 
-                                    if (!string.IsNullOrEmpty(response2))
+                                    if (!string.IsNullOrEmpty(linkResponse))
                                     {
                                         // its a proxylist that has proxies inside html table rows
                                         // atm there are 4 different implementations of proxylist tables (inside html) that we are supporting:
@@ -216,16 +216,16 @@ namespace Proxy_Multiply
                                         // - cool-proxy.net
                                         // - xroxy.com
                                         // - NNTime.com
-                                        if (temp.Contains("hidemyass.com") || temp.Contains("cool-proxy.net") || temp.Contains("xroxy.com") || temp.Contains("nntime"))
+                                        if (linkUrl.Contains("hidemyass.com") || linkUrl.Contains("cool-proxy.net") || linkUrl.Contains("xroxy.com") || linkUrl.Contains("nntime"))
                                         {
                                             string IP = null;
-                                            List<string> test = new List<string>();
+                                            List<string> tableProxies = new List<string>();
 
                                             // This is the same table pairing as for the top-level
                                             // page, but applied to a linked page. Proxies go into
                                             // matches with an empty value, so they are credited to
                                             // the crawled URL, not to this link.
-                                            foreach (string curLine in response2.Split(new string[] { "</td>" }, StringSplitOptions.RemoveEmptyEntries))
+                                            foreach (string curLine in linkResponse.Split(new string[] { "</td>" }, StringSplitOptions.RemoveEmptyEntries))
                                             {
                                                 if (Properties.Settings.Default.LimitProxiesPerUrl && proxiesFromThisUrl >= Properties.Settings.Default.LimitProxiesPerUrlNumber)
                                                     break;
@@ -235,7 +235,7 @@ namespace Proxy_Multiply
                                                     string port = Regex.Match(line, "[0-9]{1,5}").Value;
                                                     IP = IP + ":" + port;
                                                     if (RegexIpOnly.IsMatch(IP))
-                                                        test.Add(RegexIpOnly.Match(IP).Value);
+                                                        tableProxies.Add(RegexIpOnly.Match(IP).Value);
                                                     IP = null;
                                                 }
                                                 if (RegexIpOnly.IsMatch(line))
@@ -243,7 +243,7 @@ namespace Proxy_Multiply
                                                     IP = RegexIpOnly.Match(line).Value;
                                                 }
                                             }
-                                            foreach (string s in test)
+                                            foreach (string s in tableProxies)
                                             {
                                                 // The filter runs before the duplicate check, so a
                                                 // rejected port never uses up the per-URL limit.
@@ -265,7 +265,7 @@ namespace Proxy_Multiply
                                             // link, so the generic scan below is skipped.
                                             continue;
                                         }
-                                        MatchCollection mc = RegexProxy.Matches(response2);
+                                        MatchCollection mc = RegexProxy.Matches(linkResponse);
                                         foreach (Match m in mc)
                                         {
                                             if (ProxyPassesPortFilterRequirements(m.Value))
@@ -277,7 +277,7 @@ namespace Proxy_Multiply
                                                     // The link is stored as the value so that, when the
                                                     // URL manager is used, the proxy records the page it
                                                     // came from and the crawled URL as its parent.
-                                                    matches.Add(m.Value, temp);
+                                                    matches.Add(m.Value, linkUrl);
                                                     if (Properties.Settings.Default.LimitProxiesPerUrl)
                                                     {
                                                         proxiesFromThisUrl++;
@@ -309,7 +309,7 @@ namespace Proxy_Multiply
                         if (Url.Contains("hidemyass.com") || Url.Contains("cool-proxy.net") || Url.Contains("xroxy.com") || Url.Contains("nntime"))
                         {
                             string IP = null;
-                            List<string> test = new List<string>();
+                            List<string> tableProxies = new List<string>();
 
                             // Table rows are split on the closing cell tag, so each piece holds
                             // one cell's text once tags are stripped. An address seen in one cell
@@ -333,7 +333,7 @@ namespace Proxy_Multiply
                                     // RegexIpOnly, and only the matched part is kept, so text
                                     // around the pair is dropped.
                                     if (RegexIpOnly.IsMatch(IP))
-                                        test.Add(RegexIpOnly.Match(IP).Value);
+                                        tableProxies.Add(RegexIpOnly.Match(IP).Value);
                                     // Clearing IP means each address is paired with only one port.
                                     // A second number in a later cell is ignored until a new
                                     // address appears.
@@ -344,7 +344,7 @@ namespace Proxy_Multiply
                                     IP = RegexIpOnly.Match(line).Value;
                                 }
                             }
-                            foreach (string s in test)
+                            foreach (string s in tableProxies)
                             {
                                 if (ProxyPassesPortFilterRequirements(s))
                                 {
@@ -399,17 +399,17 @@ namespace Proxy_Multiply
                             break;
                         if (_utilizeUrlManager)
                         {
-                            Proxy temp = new Proxy(match);
+                            Proxy proxy = new Proxy(match);
                             // An empty value means the proxy was found directly on Url. Otherwise
                             // the value is the linked page, and Url becomes the parent.
                             if (matches[match].Equals(string.Empty))
-                                temp.LeechUrl = Url;
+                                proxy.LeechUrl = Url;
                             else
                             {
-                                temp.LeechUrl = matches[match];
-                                temp.LeechUrl_Parent = Url;
+                                proxy.LeechUrl = matches[match];
+                                proxy.LeechUrl_Parent = Url;
                             }
-                            ListProxies.TryAddProxy(temp);
+                            ListProxies.TryAddProxy(proxy);
                         }
                         else
                             ListProxies.TryAddProxy(match);
@@ -629,8 +629,8 @@ namespace Proxy_Multiply
         /// </summary>
         private void LoadAppSettings()
         {
-            String mohawk = "50726f7879204d756c7469706c79202d204a72696d20536f667477617265";
-            Text = Encoding.ASCII.GetString(FromHex(mohawk));
+            String titleHex = "50726f7879204d756c7469706c79202d204a72696d20536f667477617265";
+            Text = Encoding.ASCII.GetString(FromHex(titleHex));
             ListProxies.LoadSavedStringLists();
 
             if (Properties.Settings.Default.NextUpdate != DateTime.MinValue && Properties.Settings.Default.NextUpdate >= DateTime.Now)
@@ -680,11 +680,11 @@ namespace Proxy_Multiply
                 _FirstTimeScanning = false;
                 _initialScrape = true;
 
-                BackgroundWorker bgThreadManager = new BackgroundWorker();
-                bgThreadManager.DoWork += new DoWorkEventHandler(bgWorkerFetching_DoWork);
-                bgThreadManager.RunWorkerCompleted +=
+                BackgroundWorker bgWorkerFetching = new BackgroundWorker();
+                bgWorkerFetching.DoWork += new DoWorkEventHandler(bgWorkerFetching_DoWork);
+                bgWorkerFetching.RunWorkerCompleted +=
                     new RunWorkerCompletedEventHandler(bgWorkerFetching_RunWorkerCompleted);
-                bgThreadManager.RunWorkerAsync();
+                bgWorkerFetching.RunWorkerAsync();
                 DisableButtons();
                 _ToCrawlWbUrls.Clear();
                 foreach (string Url in ListProxies.WbUrls)
@@ -770,7 +770,7 @@ namespace Proxy_Multiply
                 // GetMoreProxies normally checks to see if _AbortFetching is set to true first, it is not
                 _testingProxiesAfterHarvest = true;
                 if (ListProxies.Proxies.Count > NumBeforeFetching)
-                    AddStatusText("All crawler threads finished! Fetched a total of " + (ListProxies.Proxies.Count - NumBeforeFetching).ToString() + " proxies from the URLs.");
+                    AddStatusText("All crawler threads finished! Fetched a total of " + (ListProxies.Proxies.Count - NumBeforeFetching) + " proxies from the URLs.");
                 else
                     AddStatusText("All crawler threads finished!");
                 // Returning when _AbortFetching is already set keeps a user-requested stop from
@@ -793,7 +793,7 @@ namespace Proxy_Multiply
             else
             {
                 if (ListProxies.Proxies.Count > NumBeforeFetching)
-                    AddStatusText("All crawler threads finished! Fetched a total of " + (ListProxies.Proxies.Count - NumBeforeFetching).ToString() + " proxies from the URLs.");
+                    AddStatusText("All crawler threads finished! Fetched a total of " + (ListProxies.Proxies.Count - NumBeforeFetching) + " proxies from the URLs.");
                 else
                     AddStatusText("All crawler threads finished!");
             }
@@ -810,10 +810,10 @@ namespace Proxy_Multiply
             return RegexProxy.IsMatch(proxy);
         }
 
-        private void ViewSearchURLs(HashSet<string> _urls)
+        private void ViewSearchURLs(HashSet<string> urls)
         {
             List<string> tempURLs = new List<string>();
-            foreach (string url in _urls)
+            foreach (string url in urls)
             {
                 tempURLs.Add(url);
             }

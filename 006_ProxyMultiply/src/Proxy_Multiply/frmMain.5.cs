@@ -393,7 +393,7 @@ namespace Proxy_Multiply
             _doneTestingProxies = new ManualResetEvent(false);
 
             //init
-            int c = 0;
+            int testCount = 0;
             Proxy item;
 
             //remove any remaining items in the testing bag (this shouldn't be the case, but just in case - this is the only place where .TryTake() should be used, so no need to lock)
@@ -408,11 +408,10 @@ namespace Proxy_Multiply
                     // is consistent. Proxies added later are not tested in this session.
                     lock (typeof(ListProxies))
                     {
-                        List<Proxy> tempProxyList = new List<Proxy>(ListProxies.Proxies);
-                        ListProxies.ProxiesToTest = new ConcurrentBag<Proxy>(tempProxyList);
+                        ListProxies.ProxiesToTest = new ConcurrentBag<Proxy>(ListProxies.Proxies);
                     }
                     //Only test the proxies that are currently in the list; afterwards, we will pause.
-                    c = ListProxies.ProxiesToTest.Count;
+                    testCount = ListProxies.ProxiesToTest.Count;
 
                     // Always starts Settings.Default.Threads tasks, even when the bag is empty.
                     // Each one is counted first so the "wait" check sees it. LongRunning gives
@@ -429,12 +428,11 @@ namespace Proxy_Multiply
                     {
                         // The argument must be a List<Proxy>. The untested-proxies menu passes
                         // one; any other type throws here and lands in the catch below.
-                        List<Proxy> passedProxyList = new List<Proxy>((List<Proxy>)e.Argument);
-                        ListProxies.ProxiesToTest = new ConcurrentBag<Proxy>(passedProxyList);
+                        ListProxies.ProxiesToTest = new ConcurrentBag<Proxy>((List<Proxy>)e.Argument);
                     }
 
                     //Test different selection
-                    c = ListProxies.ProxiesToTest.Count;
+                    testCount = ListProxies.ProxiesToTest.Count;
                     for (int i = 0; i < Settings.Default.Threads; i++)
                     {
                         Interlocked.Add(ref _numberOfTestingThreads, 1);
@@ -443,19 +441,19 @@ namespace Proxy_Multiply
                 }
 
                 //Only wait for thread signal if threads were really spawned
-                if (c > 0)
+                if (testCount > 0)
                 {
                     // The first scrape turns on auto-delete of dead proxies. RunWorkerCompleted
                     // puts back _originalDeadProxyDeleteValue once the initial scrape is finished.
                     if (_initialScrape)
                     {
-                        AddStatusText("Cleaning up initial scrape proxy list to improve proxy scraping from search engines (testing " + AddCommas(c) + " proxies)");
+                        AddStatusText("Cleaning up initial scrape proxy list to improve proxy scraping from search engines (testing " + AddCommas(testCount) + " proxies)");
                         Settings.Default.AutoDeleteDeadProxies = true;
                         Settings.Default.Save();
                     }
                     else
-                        AddStatusText("Testing " + AddCommas(c) + " proxies");
-                    // Blocks until a test thread sets _doneTestingProxies. When c is 0 nothing is
+                        AddStatusText("Testing " + AddCommas(testCount) + " proxies");
+                    // Blocks until a test thread sets _doneTestingProxies. When testCount is 0 nothing is
                     // awaited and completion runs at once.
                     _doneTestingProxies.WaitOne();
                 }
@@ -906,7 +904,7 @@ namespace Proxy_Multiply
             UpdateTotalProxyCount();
         }
 
-        private void toolStripMenuItem9_Click(object sender, EventArgs e)
+        private void eliteProxiesOnly_Click(object sender, EventArgs e)
         {
             //Check HTTP Tests
             Settings.Default.HTTP_AutoDeleteAnon = true;
@@ -914,7 +912,7 @@ namespace Proxy_Multiply
             Settings.Default.HTTP_CheckAnon = true;
         }
 
-        private void toolStripMenuItem3_Click(object sender, EventArgs e)
+        private void proxiesForAllPurposes_Click(object sender, EventArgs e)
         {
             //Uncheck all HTTP tests
             Settings.Default.HTTP_AutoDeleteAnon = false;
@@ -923,7 +921,7 @@ namespace Proxy_Multiply
             Settings.Default.HTTP_CheckAnon = false;
         }
 
-        private void toolStripMenuItem5_Click(object sender, EventArgs e)
+        private void proxiesForScrapebox_Click(object sender, EventArgs e)
         {
             //Searching for anon google proxies
             Settings.Default.HTTP_AutoDeleteAnon = false;
@@ -933,7 +931,7 @@ namespace Proxy_Multiply
             Settings.Default.HTTP_CheckAnon = true;
         }
 
-        private void toolStripMenuItem6_Click(object sender, EventArgs e)
+        private void anonProxiesOnly_Click(object sender, EventArgs e)
         {
             Settings.Default.HTTP_AutoDeleteAnon = false;
             Settings.Default.HTTP_AutoDeleteGoogleDisabled = false;
@@ -941,7 +939,7 @@ namespace Proxy_Multiply
             Settings.Default.HTTP_CheckAnon = true;
         }
 
-        private void toolStripMenuItem7_Click(object sender, EventArgs e)
+        private void proxiesForNhSeo_Click(object sender, EventArgs e)
         {
             //Only check for transparent proxies
             Settings.Default.HTTP_AutoDeleteAnon = false;

@@ -534,7 +534,7 @@ namespace Proxy_Multiply
                                 }
                                 else
                                 {
-                                    tw.WriteLine("\"" + proxy.Address + "\",\"" + proxy.Speed + "\",\"" + proxy.Type + "\",\"" + proxy.Country + "\",\"" + proxy.Status + "\",\"" + proxy.LastChecked.ToString() + "\"");
+                                    tw.WriteLine("\"" + proxy.Address + "\",\"" + proxy.Speed + "\",\"" + proxy.Type + "\",\"" + proxy.Country + "\",\"" + proxy.Status + "\",\"" + proxy.LastChecked + "\"");
                                 }
                             }
                         }

@@ -49,14 +49,14 @@ namespace Proxy_Multiply
 
             // "Proxy Type" menu
             gENERALToolStripMenuItem = item("GENERAL", null);
-            proxiesForAllPurposes = item("Proxies for all purposes", toolStripMenuItem3_Click);
-            anonProxiesOnly = item("Anonymous proxies only", toolStripMenuItem6_Click);
-            eliteProxiesOnly = item("Elite proxies only", toolStripMenuItem9_Click);
+            proxiesForAllPurposes = item("Proxies for all purposes", proxiesForAllPurposes_Click);
+            anonProxiesOnly = item("Anonymous proxies only", anonProxiesOnly_Click);
+            eliteProxiesOnly = item("Elite proxies only", eliteProxiesOnly_Click);
             transparentProxiesOnlyToolStripMenuItem = item("Transparent proxies only", transparentProxiesOnlyToolStripMenuItem_Click);
             aPPLICATIONSPECIFICToolStripMenuItem = item("APPLICATION SPECIFIC", null);
-            proxiesForScrapebox = item("Google-enabled anonymous proxies", toolStripMenuItem5_Click);
+            proxiesForScrapebox = item("Google-enabled anonymous proxies", proxiesForScrapebox_Click);
             proxiesForUltimateNicheFinderGoogleEnabledToolStripMenuItem = item("Google-enabled proxies", proxiesForUltimateNicheFinderGoogleEnabledToolStripMenuItem_Click);
-            proxiesForNhSeo = item("Non-transparent proxies", toolStripMenuItem7_Click);
+            proxiesForNhSeo = item("Non-transparent proxies", proxiesForNhSeo_Click);
             wEBSITESPECIFICToolStripMenuItem = item("WEBSITE SPECIFIC", null);
             proxiesForAllWebsitesToolStripMenuItem = item("Proxies for all websites", proxiesForAllWebsitesToolStripMenuItem_Click);
             youTubeEnabledProxiesToolStripMenuItem = item("YouTube-enabled proxies", youTubeEnabledProxiesToolStripMenuItem_Click);

@@ -261,7 +261,7 @@ namespace Proxy_Multiply
                             if (!tempFilePath.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) && !tempFilePath.EndsWith(".csv", StringComparison.OrdinalIgnoreCase)) throw new Exception();
                             if (File.Exists(tempFilePath))
                             {
-                                using (FileStream fileStream = File.OpenWrite(tempFilePath))
+                                using (File.OpenWrite(tempFilePath))
                                 {
                                     _CommandLineOutputFile = tempFilePath;
                                     _CommandLineOutputToFile = true;
@@ -269,7 +269,7 @@ namespace Proxy_Multiply
                             }
                             else
                             {
-                                using (StreamWriter streamWriter = File.CreateText(tempFilePath))
+                                using (File.CreateText(tempFilePath))
                                 {
                                     _CommandLineOutputFile = tempFilePath;
                                     _CommandLineOutputToFile = true;
@@ -466,8 +466,7 @@ namespace Proxy_Multiply
             }
             else
             {
-                string html = (string) e.Result;
-                MyIpAddress = html;
+                MyIpAddress = (string) e.Result;
             }
             _doneGettingIP.Set();
         }
@@ -501,12 +500,10 @@ namespace Proxy_Multiply
                 using (RequestState rs = new RequestState())
                 {
                     rs.request = webRequest;
-                    DateTime requestStart = DateTime.Now;
                     webRequest.BeginGetResponse(RespCallbackWithData, rs);
 
                     // Wait the maximum wait handle time / close.
                     rs.doneRequesting.WaitOne(Properties.Settings.Default.HTTP_Timeout * 1000);
-                    DateTime requestStop = DateTime.Now;
 
                     // Parse the test results.
                     if (rs.ProxyIsGood)
